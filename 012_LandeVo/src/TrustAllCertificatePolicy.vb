@@ -1,0 +1,18 @@
+Imports System.Net
+Imports System.Security.Cryptography.X509Certificates
+Public Class TrustAllCertificatePolicy
+    Implements System.Net.ICertificatePolicy
+
+    Public Function CheckValidationResult(ByVal srvPoint As ServicePoint, _
+                     ByVal certificate As X509Certificate, ByVal request As WebRequest, _
+                     ByVal certificateProblem As Integer) _
+                     As Boolean _
+                     Implements System.Net.ICertificatePolicy.CheckValidationResult
+
+        ' Accepts the certificate only when certificateProblem is zero; any nonzero problem code
+        ' rejects the request.
+        Return (certificateProblem = 0)
+
+    End Function
+
+End Class
