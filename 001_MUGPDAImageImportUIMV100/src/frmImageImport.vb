@@ -19,7 +19,7 @@ Public Class frmImageImport
 	''' Base path with no extension, in the executable's folder. Every file name below is built by
 	''' appending to it.
 	''' </summary>
-	Dim m_sFileName As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) + "\MUGPDAImage"
+	Dim m_sFileName As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) + "\MUGPDAImage"
   Dim m_sCommURL As String
 	Dim m_sSQLServer As String
 	Dim m_sDSN As String
@@ -442,10 +442,10 @@ L0:
     m_oMV100.DrawBitmap(m_oCurrentBitmap)
     ' A stale .bmp from an earlier capture is removed first, so the existence check in
     ' WriteCameraImageToFile reflects this capture only.
-    If System.IO.File.Exists(m_sFileName & ".bmp") Then
-      System.IO.File.Delete(m_sFileName & ".bmp")
+    If System.IO.File.Exists(m_sFileName & ".BMP") Then
+      System.IO.File.Delete(m_sFileName & ".BMP")
     End If
-    CrossMatch.Hardware.Handheld.MV100.SaveBitmap(m_sFileName & ".bmp", m_oCurrentBitmap)
+    CrossMatch.Hardware.Handheld.MV100.SaveBitmap(m_sFileName & ".BMP", m_oCurrentBitmap)
     btnAction.Text = "Live"
     btnOK.Enabled = True
     btnCancel.Enabled = True
@@ -507,7 +507,7 @@ L0:
 		On Error GoTo L0
 		WriteCameraImageToFile = 1
     ' The bitmap was already saved at capture time, so this only confirms that the file is there.
-    If System.IO.File.Exists(m_sFileName & ".bmp") = False Then
+    If System.IO.File.Exists(m_sFileName & ".BMP") = False Then
       m_oMUGPDADisplayStatus.HideStatus()
 			m_sLastError = "Bmp writing failed.  Bmp file does not exist."
 			Exit Function
@@ -545,7 +545,7 @@ L0:
     End If
     m_oMUGPDADisplayStatus.DisplayStatus(Me.Text, "Processing Image")
     ' Takes the base path without an extension and writes <base>.<ext> beside the source .bmp.
-    lRetVal = oImageConvert.ConvertImage(m_sFileName, MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.eBMP, m_eImageType, 0, 0, 0, 0, 0)
+    lRetVal = oImageConvert.ConvertImage(m_sFileName, MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP, m_eImageType, 0, 0, 0, 0, 0)
     If lRetVal <> 0 Then
       m_oMUGPDADisplayStatus.HideStatus()
       m_sLastError = oImageConvert.LastError()

@@ -245,10 +245,10 @@ Public Class frmPassword
     End Sub
 
     Private Sub PlaceControls()
-        Dim pDisplay As RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        Dim pDisplay As MUGPDADisplayForm.clsMUGPDADisplayForm
         Dim lTop As Long, lLeft As Long, lWidth As Long, lHeight As Long
 
-        pDisplay = New RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        pDisplay = New MUGPDADisplayForm.clsMUGPDADisplayForm
         pDisplay.GetWorkingDimensions(Me, lTop, lLeft, lWidth, lHeight, InputPanel1)
 
 
@@ -286,8 +286,8 @@ Public Class frmPassword
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         Dim sError As String
         Dim bVerified As Boolean
-        Dim lRet As Integer, pParams As Collection, pParam As RENSAFENCommXML.clsCommDBParam
-        Dim pComm As RENSAFENCommXML.clsRENSAFENCommXML
+        Dim lRet As Integer, pParams As Collection, pParam As MUGPDACommXML.clsCommDBParam
+        Dim pComm As MUGPDACommXML.clsMUGPDACommXML
 
         On Error GoTo ErrorHandler
 
@@ -334,16 +334,16 @@ Public Class frmPassword
 
             ' The parameters go in positions 1 to 3, the same order used for UserPasswordVerify,
             ' but here the new password is sent instead of the old one.
-            pParam = New RENSAFENCommXML.clsCommDBParam("LocationCode", 1, False, m_sSite, Nothing, False)
+            pParam = New MUGPDACommXML.clsCommDBParam("LocationCode", 1, False, m_sSite, Nothing, False)
             pParams.Add(pParam)
 
-            pParam = New RENSAFENCommXML.clsCommDBParam("UserName", 2, False, txtUserName.Text, Nothing, False)
+            pParam = New MUGPDACommXML.clsCommDBParam("UserName", 2, False, txtUserName.Text, Nothing, False)
             pParams.Add(pParam)
 
-            pParam = New RENSAFENCommXML.clsCommDBParam("Password", 3, False, txtNewPassword.Text, Nothing, False)
+            pParam = New MUGPDACommXML.clsCommDBParam("Password", 3, False, txtNewPassword.Text, Nothing, False)
             pParams.Add(pParam)
 
-            pComm = New RENSAFENCommXML.clsRENSAFENCommXML
+            pComm = New MUGPDACommXML.clsMUGPDACommXML
             With pComm
                 .CommURL = m_sCommURL
                 .SQLServer = m_sSQLServer
@@ -351,7 +351,7 @@ Public Class frmPassword
                 .DBUserName = m_sDBUserName
                 .DBPassword = m_sDBPassword
 
-                lRet = .ExecuteProcedure("UserPasswordUpdateByName", False, True, RENSAFENCommXML.return_type.MUXML_LONG, pParams)
+                lRet = .ExecuteProcedure("UserPasswordUpdateByName", False, True, MUGPDACommXML.return_type.MUXML_LONG, pParams)
             End With
 
             If (lRet <> 0) Then
@@ -379,8 +379,8 @@ ErrorHandler:
     Private Function VerifyUser(ByRef bVerified As Boolean) As Integer
         On Error GoTo ErrorHandler
 
-        Dim pComm As RENSAFENCommXML.clsRENSAFENCommXML
-        Dim pParams As Collection, pParam As RENSAFENCommXML.clsCommDBParam
+        Dim pComm As MUGPDACommXML.clsMUGPDACommXML
+        Dim pParams As Collection, pParam As MUGPDACommXML.clsCommDBParam
         Dim iRet As Integer
 
         ' Defaults to 1 so that any error jumping to the handler returns nonzero. Reaching the end
@@ -390,16 +390,16 @@ ErrorHandler:
 
         pParams = New Collection
 
-        pParam = New RENSAFENCommXML.clsCommDBParam("LocationCode", 1, False, m_sSite, Nothing, False)
+        pParam = New MUGPDACommXML.clsCommDBParam("LocationCode", 1, False, m_sSite, Nothing, False)
         pParams.Add(pParam)
 
-        pParam = New RENSAFENCommXML.clsCommDBParam("UserName", 2, False, txtUserName.Text, Nothing, False)
+        pParam = New MUGPDACommXML.clsCommDBParam("UserName", 2, False, txtUserName.Text, Nothing, False)
         pParams.Add(pParam)
 
-        pParam = New RENSAFENCommXML.clsCommDBParam("Password", 3, False, txtOldPassword.Text, Nothing, False)
+        pParam = New MUGPDACommXML.clsCommDBParam("Password", 3, False, txtOldPassword.Text, Nothing, False)
         pParams.Add(pParam)
 
-        pComm = New RENSAFENCommXML.clsRENSAFENCommXML
+        pComm = New MUGPDACommXML.clsMUGPDACommXML
         With pComm
             .CommURL = m_sCommURL
             .SQLServer = m_sSQLServer
@@ -407,7 +407,7 @@ ErrorHandler:
             .DBUserName = m_sDBUserName
             .DBPassword = m_sDBPassword
 
-            iRet = .ExecuteProcedure("UserPasswordVerify", False, True, RENSAFENCommXML.return_type.MUXML_LONG, pParams)
+            iRet = .ExecuteProcedure("UserPasswordVerify", False, True, MUGPDACommXML.return_type.MUXML_LONG, pParams)
         End With
 
         ' The user counts as verified only when the procedure's ReturnValue equals "0". Any other

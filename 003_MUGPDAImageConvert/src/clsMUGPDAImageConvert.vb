@@ -42,8 +42,10 @@ Public Class clsMUGPDAImageConvert
                 Return "BMP"
             Case clsIFImportUI.MUGPDAImageType.JPEG
                 Return "JPEG"
+            Case clsIFImportUI.MUGPDAImageType.WSQ
+                Return "WSQ"
         End Select
-        ' Types other than BMP and JPEG return Nothing, which concatenates as an empty string, so
+        ' Types other than BMP, JPEG and WSQ return Nothing, which concatenates as an empty string, so
         ' the built file name ends with ".".
         Return Nothing
     End Function
@@ -83,6 +85,8 @@ Public Class clsMUGPDAImageConvert
                 Select Case eDestinationImageType
                     Case clsIFImportUI.MUGPDAImageType.JPEG
                         iFncReturn = ConvertBMPtoJPEG(sSourceFullFileName, sDestinationFullFileName)
+                    Case clsIFImportUI.MUGPDAImageType.WSQ
+                        iFncReturn = ConvertBMPtoWSQ(sSourceFullFileName, sDestinationFullFileName, iWidth, iHeight, iPpi, dBitrate)
                     Case Else
                         m_sLastError = "Invalid ImageType conversion request: unhandled destination ImageType: " _
                                         & GetImageTypeFileExtension(eDestinationImageType)
@@ -97,7 +101,7 @@ Public Class clsMUGPDAImageConvert
 
         End Select
 
-        ' On failure, ConvertBMPtoJPEG has already set m_sLastError, so it is left as is here.
+        ' On failure, ConvertBMPtoJPEG or ConvertBMPtoWSQ has already set m_sLastError, so it is left as is here.
         If iFncReturn <> 0 Then
             Return iReturn
         End If

@@ -905,7 +905,7 @@ L0:
             .KeepAlive = True
             .Compress = False
             .ReturnImageByteArrayToCaller = True
-            .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.Bitmap
+            .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP
             .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.Fingerprints
             oResult = .Display()
         End With
@@ -932,7 +932,7 @@ L0:
                 .KeepAlive = True
                 .Compress = False
                 .ReturnImageByteArrayToCaller = True
-                .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.Bitmap
+                .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP
                 .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.Fingerprints
                 oResult = .Display()
             End With

@@ -3,16 +3,16 @@
 ''' the dialog, the encoded image bytes, and whether the user accepted the print.
 ''' </summary>
 Public Class clsFingerReturn
-    Private m_eImageType As MUGPDAIFImportUI.clsIFImportUI.RENSAFENImageType
+    Private m_eImageType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
     Private m_sFinger As String
     Private m_bOK As Boolean
     Private m_oFingerprint As Byte()
 
-    Public Property ImageType() As MUGPDAIFImportUI.clsIFImportUI.RENSAFENImageType
+    Public Property ImageType() As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
         Get
             ImageType = m_eImageType
         End Get
-        Set(ByVal Value As MUGPDAIFImportUI.clsIFImportUI.RENSAFENImageType)
+        Set(ByVal Value As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType)
             m_eImageType = Value
         End Set
     End Property

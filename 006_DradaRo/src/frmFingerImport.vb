@@ -19,7 +19,7 @@ Public Class frmFingerImport
     ''' Working files are written next to the executing assembly, so that directory must be writable
     ''' on the device.
     ''' </summary>
-    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) & "\"
+    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\"
     ''' <summary>
     ''' Base name without an extension. Each step appends its own suffix, such as
     ''' RENSAFENFinger.bmp, RENSAFENFinger.&lt;ext&gt; and RENSAFENFinger.&lt;ext&gt;.cmp. Field
@@ -52,7 +52,7 @@ Public Class frmFingerImport
     Private m_sFI_ID As String
     Private m_bReturnImageByteArrayToCaller As Boolean
     Private m_oImageByteArray As Byte()
-    Private m_eImageType As MUGPDAIFImportUI.clsIFImportUI.RENSAFENImageType
+    Private m_eImageType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
     Private m_sFinger As String
     Private m_bCompress As Boolean
     Private m_bLocal As Boolean
@@ -65,7 +65,7 @@ Public Class frmFingerImport
     Private m_oCurrentBitmap As IntPtr = Nothing
     Private m_bInputPanelEnabled As Boolean
 
-    Private m_oRENSAFENDisplayStatus As RENSAFENDisplayStatus.clsRENSAFENDisplayStatus = New RENSAFENDisplayStatus.clsRENSAFENDisplayStatus
+    Private m_oRENSAFENDisplayStatus As MUGPDADisplayStatus.clsMUGPDADisplayStatus = New MUGPDADisplayStatus.clsMUGPDADisplayStatus
 
     Private m_sLastError As String
     Private m_bOK As Boolean
@@ -245,11 +245,11 @@ Public Class frmFingerImport
         End Set
     End Property
 
-    Public Property ImageType() As MUGPDAIFImportUI.clsIFImportUI.RENSAFENImageType
+    Public Property ImageType() As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
         Get
             ImageType = m_eImageType
         End Get
-        Set(ByVal Value As MUGPDAIFImportUI.clsIFImportUI.RENSAFENImageType)
+        Set(ByVal Value As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType)
             m_eImageType = Value
         End Set
     End Property
@@ -367,7 +367,7 @@ Public Class frmFingerImport
         On Error GoTo ErrorHandler
 
         Dim lTmpIndexP As Integer
-        Dim oCode As RENSAFENClass.clsCode
+        Dim oCode As MUGPDAClass.clsCode
         Dim sFinger As String
         Dim iRet As Integer
 
@@ -456,7 +456,7 @@ ErrorHandler:
         Dim lHeight As Long
         Dim lWidth As Long
 
-        Dim oDisplayForm As New RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        Dim oDisplayForm As New MUGPDADisplayForm.clsMUGPDADisplayForm
         oDisplayForm.GetWorkingDimensions(Me, lTop, lLeft, lHeight, lWidth, InputPanel1)
 
         'Buttons
@@ -511,6 +511,7 @@ ErrorHandler:
         Me.btnAction.Enabled = True
         Me.btnOK.Text = "OK"
         Me.btnCancel.Enabled = True
+        Me.cboFinger.Enabled = True
 
         Return 0
 
@@ -584,57 +585,57 @@ ErrorHandler:
         Dim col As Collection
         Dim lReturn As Integer
         Dim sError As String
-        Dim oCode As RENSAFENClass.clsCode
+        Dim oCode As MUGPDAClass.clsCode
 
 
         col = New Collection
 
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "1"
         oCode.Code = "LT"
         oCode.Description = "Left Thumb"
         col.Add(oCode)
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "2"
         oCode.Code = "LI"
         oCode.Description = "Left Index"
         col.Add(oCode)
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "3"
         oCode.Code = "LM"
         oCode.Description = "Left Middle"
         col.Add(oCode)
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "4"
         oCode.Code = "LR"
         oCode.Description = "Left Ring"
         col.Add(oCode)
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "5"
         oCode.Code = "LL"
         oCode.Description = "Left Little"
         col.Add(oCode)
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "6"
         oCode.Code = "RT"
         oCode.Description = "Right Thumb"
         col.Add(oCode)
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "7"
         oCode.Code = "RI"
         oCode.Description = "Right Index"
         col.Add(oCode)
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "8"
         oCode.Code = "RM"
         oCode.Description = "Right Middle"
         col.Add(oCode)
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "9"
         oCode.Code = "RR"
         oCode.Description = "Right Ring"
         col.Add(oCode)
-        oCode = New RENSAFENClass.clsCode
+        oCode = New MUGPDAClass.clsCode
         oCode.C_ID = "10"
         oCode.Code = "RL"
         oCode.Description = "Right Little"
@@ -831,10 +832,10 @@ ErrorHandler:
 
         ' The old file is deleted first so that the existence check below proves this call wrote
         ' the bitmap.
-        If System.IO.File.Exists(m_sFileName & ".bmp") Then System.IO.File.Delete(m_sFileName & ".bmp")
-        CrossMatch.Hardware.Handheld.MV100.SaveBitmap(m_sFileName & ".bmp", m_oCurrentBitmap)
+        If System.IO.File.Exists(m_sFileName & ".BMP") Then System.IO.File.Delete(m_sFileName & ".BMP")
+        CrossMatch.Hardware.Handheld.MV100.SaveBitmap(m_sFileName & ".BMP", m_oCurrentBitmap)
 
-        If Not System.IO.File.Exists(m_sFileName & ".bmp") Then
+        If Not System.IO.File.Exists(m_sFileName & ".BMP") Then
             m_oRENSAFENDisplayStatus.HideStatus()
             m_sLastError = "Bmp writing failed.  Bmp file does not exist."
             Return 1
@@ -861,12 +862,12 @@ ErrorHandler:
         Dim oFingerBytes() As Byte
         Dim oFingerStream As System.IO.FileStream
 
-        Dim oComm As RENSAFENCommXML.clsRENSAFENCommXML
-        Dim oCompressor As RENSAFENHuffman.clsRENSAFENHuffman
-        Dim oCode As RENSAFENClass.clsCode
+        Dim oComm As MUGPDACommXML.clsMUGPDACommXML
+        Dim oCompressor As MUGPDAHuffman.clsMUGPDAHuffman
+        Dim oCode As MUGPDAClass.clsCode
 
-        Dim oIC As RENSAFENImageConvert.clsRENSAFENImageConvert = New RENSAFENImageConvert.clsRENSAFENImageConvert
-        oCompressor = New RENSAFENHuffman.clsRENSAFENHuffman
+        Dim oIC As MUGPDAImageConvert.clsMUGPDAImageConvert = New MUGPDAImageConvert.clsMUGPDAImageConvert
+        oCompressor = New MUGPDAHuffman.clsMUGPDAHuffman
 
 
         oCode = Me.cboFinger.SelectedItem
@@ -908,7 +909,7 @@ ErrorHandler:
         ' ConvertImage is given the base name without an extension; the source is always the BMP
         ' just written.
         iRet = oIC.ConvertImage(m_sFileName, _
-                MUGPDAIFImportUI.clsIFImportUI.RENSAFENImageType.Bmp, _
+                MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP, _
                 m_eImageType, 0, 0, 0, 0, 0.0)
 
         If iRet <> 0 Then
@@ -970,7 +971,7 @@ ErrorHandler:
             If Not m_bReturnImageByteArrayToCaller Then
                 m_oRENSAFENDisplayStatus.DisplayStatus(Me.Text, "Sending Print to Database")
 
-                oComm = New RENSAFENCommXML.clsRENSAFENCommXML
+                oComm = New MUGPDACommXML.clsMUGPDACommXML
 
                 With oComm
                     .CommURL = m_sCommURL

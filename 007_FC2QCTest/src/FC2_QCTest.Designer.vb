@@ -40,7 +40,7 @@ Partial Class FC2_QCTest
 		'
 		Me.Button1.Location = New System.Drawing.Point(16, 3)
 		Me.Button1.Name = "Button1"
-		Me.Button1.Size = New System.Drawing.Size(72, 20)
+		Me.Button1.Size = New System.Drawing.Size(72, 22)
 		Me.Button1.TabIndex = 0
 		Me.Button1.Text = "Get File"
 		'
@@ -104,7 +104,7 @@ Partial Class FC2_QCTest
 		'
 		Me.Button2.Location = New System.Drawing.Point(94, 3)
 		Me.Button2.Name = "Button2"
-		Me.Button2.Size = New System.Drawing.Size(72, 20)
+		Me.Button2.Size = New System.Drawing.Size(72, 22)
 		Me.Button2.TabIndex = 13
 		Me.Button2.Text = "QUIT"
 		'

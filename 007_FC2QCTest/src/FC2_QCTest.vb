@@ -17,6 +17,7 @@ Public Class FC2_QCTest
 		On Error GoTo FileError
 
 		If (Not (m_oBitmap Is Nothing)) Then
+			pbImage.Image = Nothing
 			m_oBitmap.Dispose()
 			m_oBitmap = Nothing
 		End If

@@ -241,7 +241,7 @@ namespace Jalmedor.SDKInterop
 			o_Info = null;
 			// On success ownership of this block passes to the returned DeviceInfo, which frees it
 			// on Dispose; on failure it is freed here.
-			IntPtr Ptr = MemoryManager.AllocHeap(80);
+			IntPtr Ptr = MemoryManager.AllocHeap(144);
 			// The first int of the block carries the structure version the native side expects,
 			// here DEVICEINFO_VERSION.
 			Marshal.WriteInt32(Ptr,0,DEVICEINFO_VERSION);

@@ -1406,7 +1406,7 @@ ErrorHandler:
             .KeepAlive = True
             .Compress = False
             .ReturnImageByteArrayToCaller = True
-            .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.MUGPDAImageTypeWSQ
+            .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.WSQ
             .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.MUGPDAImportFingerprint ' (0 = General Import, 1 = Photo, 2 = Fingerprint)
 
             ' Returns oImportUI.ImageFileName
@@ -1445,7 +1445,7 @@ ErrorHandler:
                 .KeepAlive = True
                 .Compress = False
                 .ReturnImageByteArrayToCaller = True
-                .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.MUGPDAImageTypeWSQ
+                .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.WSQ
                 .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.MUGPDAImportFingerprint ' (0 = General Import, 1 = Photo, 2 = Fingerprint)
                 ' Returns oImportUI.ImageFileName
                 ' Returns oImportUI.Finger

@@ -46,7 +46,7 @@ L0:
         Dim lWindowsTaskbarHeight As Int64
         Dim lWorkingFormWidth As Int64
 
-        Dim oDisplayStatus As New RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        Dim oDisplayStatus As New MUGPDADisplayForm.clsMUGPDADisplayForm
 
         'Position and Size the Form
         Call oDisplayStatus.GetWorkingDimensions(Me, lWindowTopPosition, lWindowLeftPosition, lWindowsTaskbarHeight, lWorkingFormWidth, Me.InputPanel1)

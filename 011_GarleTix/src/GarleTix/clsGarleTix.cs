@@ -28,7 +28,7 @@ namespace GarleTix
 		/// GIF is the image type until the caller sets another one or a successful Display returns
 		/// one.
 		/// </summary>
-		private   clsIFImportUI.RENSAFENImageType			m_eImageType=clsIFImportUI.RENSAFENImageType.eGIF;
+		private   clsIFImportUI.MUGPDAImageType			m_eImageType=clsIFImportUI.MUGPDAImageType.GIF;
 		private   string							m_sFinger="";
 		private   bool								m_bReturnImageByteArrayToCaller=false;
 		private   byte[]						    m_oImageByteArray;
@@ -286,7 +286,7 @@ namespace GarleTix
 		/// <summary>
 		/// Support ImageType.
 		/// </summary>
-		clsIFImportUI.RENSAFENImageType clsIFImportUI.ImageType
+		clsIFImportUI.MUGPDAImageType clsIFImportUI.ImageType
 		{
 			get
 			{
