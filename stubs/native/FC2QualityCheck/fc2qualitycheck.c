@@ -70,8 +70,8 @@ static void thin(unsigned char *b, int w, int h)
                     n[4] = p[w]; n[5] = p[w - 1]; n[6] = p[-1]; n[7] = p[-w - 1]; n[8] = n[0];
                     for (k = 0; k < 8; k++) { cnt += n[k]; trans += !n[k] && n[k + 1]; }
                     if (cnt < 2 || cnt > 6 || trans != 1) continue;
-                    if (pass == 0 ? (n[0] * n[2] * n[4] || n[2] * n[4] * n[6])
-                                  : (n[0] * n[2] * n[6] || n[0] * n[4] * n[6])) continue;
+                    if (pass == 0 ? ((n[0] && n[2] && n[4]) || (n[2] && n[4] && n[6]))
+                                  : ((n[0] && n[2] && n[6]) || (n[0] && n[4] && n[6]))) continue;
                     del[y * w + x] = 1;
                 }
             for (k = 0; k < w * h; k++) if (del[k]) { b[k] = 0; changed = 1; }
@@ -118,7 +118,7 @@ int fnQualityCheckFC2(char *sBmpFileName, int *iQuality, int *iMinutiae, int *iC
                     for (x = bx * BS; x < bx * BS + BS; x++)
                         bin[y * w + x] = x > 0 && y > 0 && x < w - 1 && y < h - 1 && g[y * w + x] < mean;
         }
-    *iQuality = bw * bh ? (int)(100.0 * qsum / (bw * bh) + 0.5) : 0;
+    *iQuality = bw > 0 && bh > 0 ? (int)(100.0 * qsum / (bw * bh) + 0.5) : 0;
 
     /* Minutiae: crossing number on the skeleton, away from the print's edge. */
     thin(bin, w, h);
