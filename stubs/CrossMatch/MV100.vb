@@ -216,9 +216,11 @@ Namespace CrossMatch.Hardware.Handheld
             Return oFrame
         End Function
 
-        ' The device's buttons: arrow keys and Enter while the parent form is the active one.
+        ' The device's buttons: arrow keys and Enter pressed in the parent form.
         Private Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
-            If m.Msg <> &H100 OrElse m_oParent Is Nothing OrElse Form.ActiveForm IsNot m_oParent Then Return False
+            If m.Msg <> &H100 OrElse m_oParent Is Nothing Then Return False
+            Dim oControl As Control = Control.FromChildHandle(m.HWnd)
+            If oControl Is Nothing OrElse oControl.FindForm() IsNot m_oParent Then Return False
             Dim aKeys() As Keys = {Keys.Up, Keys.Down, Keys.Left, Keys.Right, Keys.Enter}
             Dim iButton As Integer = Array.IndexOf(aKeys, CType(m.WParam.ToInt32() And &HFFFF, Keys))
             If iButton < 0 Then Return False
