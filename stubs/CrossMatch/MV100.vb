@@ -216,11 +216,10 @@ Namespace CrossMatch.Hardware.Handheld
             Return oFrame
         End Function
 
-        ' The device's buttons: arrow keys and Enter pressed in the parent form.
+        ' The device's buttons: arrow keys and Enter, pressed in any window of the program while the
+        ' parent form is shown (the device's buttons do not depend on the keyboard focus).
         Private Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
-            If m.Msg <> &H100 OrElse m_oParent Is Nothing Then Return False
-            Dim oControl As Control = Control.FromChildHandle(m.HWnd)
-            If oControl Is Nothing OrElse oControl.FindForm() IsNot m_oParent Then Return False
+            If m.Msg <> &H100 OrElse m_oParent Is Nothing OrElse Not m_oParent.Visible Then Return False
             Dim aKeys() As Keys = {Keys.Up, Keys.Down, Keys.Left, Keys.Right, Keys.Enter}
             Dim iButton As Integer = Array.IndexOf(aKeys, CType(m.WParam.ToInt32() And &HFFFF, Keys))
             If iButton < 0 Then Return False
