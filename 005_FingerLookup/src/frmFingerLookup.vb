@@ -906,7 +906,7 @@ L0:
             .Compress = False
             .ReturnImageByteArrayToCaller = True
             .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP
-            .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.Fingerprints
+            .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.MUGPDAImportFingerprint
             oResult = .Display()
         End With
         ' Display returning False means the capture was not completed. This returns 0 with
@@ -933,7 +933,7 @@ L0:
                 .Compress = False
                 .ReturnImageByteArrayToCaller = True
                 .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP
-                .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.Fingerprints
+                .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.MUGPDAImportFingerprint
                 oResult = .Display()
             End With
             If oResult = False Then

@@ -2,89 +2,113 @@
  * Stand-in for EBCallbacks.dll (also loaded as EbCallbacks.dll), the Jalmedor handheld's bridge
  * between the EasyBiometry capture calls and 009's managed callback thread
  * (EasyBiometry.CallbackHandler). EBC_* run the EasyBiometry stand-in's capture; at each progress
- * status the bridge publishes the callback block (GetCallbackInfo), signals the begin event, waits
- * for the end event that the callback thread signals once the managed callback has answered
- * (SetCallbackReturnValue), and hands that answer back to the capture (non-zero cancels).
- * Events are auto-reset events of Windows CE (SignalEvent/WaitForEvent on a handle), made of a
- * pthread mutex and condition; they live as long as the process.
+ * status the bridge publishes the callback block (GetCallbackInfo), signals the begin event and
+ * waits until the callback thread has answered (SetCallbackReturnValue) and signalled the end
+ * event; the answer goes back to the capture (non-zero cancels).
+ * The events are Windows CE style handles for SignalEvent/WaitForEvent. 009 signals the begin event
+ * itself only to stop a handler thread (CallbackHandler.Terminate), and every handler shares the
+ * same handles, so such a stop wakes every handler thread created before it (each thread's own stop
+ * is then never taken by another thread), while a published status wakes one thread. A block is
+ * answered once; a wake-up that finds none only signals a spare end event, which the bridge passes
+ * over until its answer has come.
  */
 #include <pthread.h>
 #include <stdint.h>
-#include <stdlib.h>
 #include "EasyBiometry.h"
 
 #define WAIT_OBJECT_0 0u
 #define WAIT_FAILED 0xFFFFFFFFu
 
-typedef struct { pthread_mutex_t lock; pthread_cond_t cond; int set; } event_t;
-
 static pthread_mutex_t guard = PTHREAD_MUTEX_INITIALIZER;
-static event_t *begin_event, *end_event;
-static int users;
-static uint32_t *volatile current;
-static volatile int answer;
+static pthread_cond_t changed = PTHREAD_COND_INITIALIZER;
+static char begin_event, end_event;
+static int users, begin_pending, end_pending, answered, answer;
+static long stops, stops_at_init;
+static __thread long stops_seen = -1;
+static uint32_t *current;
 
-static event_t *new_event(void)
+int SignalEvent(void *e)
 {
-    event_t *e = calloc(1, sizeof *e);
-    pthread_mutex_init(&e->lock, NULL);
-    pthread_cond_init(&e->cond, NULL);
-    return e;
-}
-
-int SignalEvent(event_t *e)
-{
-    if (!e) return 0;
-    pthread_mutex_lock(&e->lock);
-    e->set = 1;
-    pthread_cond_signal(&e->cond);
-    pthread_mutex_unlock(&e->lock);
+    if (e != &begin_event && e != &end_event) return 0;
+    pthread_mutex_lock(&guard);
+    if (e == &begin_event) stops++;
+    else end_pending = 1;
+    pthread_cond_broadcast(&changed);
+    pthread_mutex_unlock(&guard);
     return 1;
 }
 
-unsigned WaitForEvent(event_t *e)
+unsigned WaitForEvent(void *e)
 {
-    if (!e) return WAIT_FAILED;
-    pthread_mutex_lock(&e->lock);
-    while (!e->set) pthread_cond_wait(&e->cond, &e->lock);
-    e->set = 0;
-    pthread_mutex_unlock(&e->lock);
+    if (e != &begin_event && e != &end_event) return WAIT_FAILED;
+    pthread_mutex_lock(&guard);
+    if (e == &end_event) {
+        while (!end_pending) pthread_cond_wait(&changed, &guard);
+        end_pending = 0;
+    } else {
+        if (stops_seen < 0) stops_seen = stops_at_init;
+        while (!begin_pending && stops <= stops_seen) pthread_cond_wait(&changed, &guard);
+        if (stops > stops_seen) stops_seen = stops;
+        else begin_pending = 0;
+    }
+    pthread_mutex_unlock(&guard);
     return WAIT_OBJECT_0;
 }
 
 void InitCallbacks(void)
 {
     pthread_mutex_lock(&guard);
-    if (!begin_event) {
-        begin_event = new_event();
-        end_event = new_event();
-    }
     users++;
+    stops_at_init = stops;
     pthread_mutex_unlock(&guard);
 }
 
 void FreeCallbacks(void)
 {
     pthread_mutex_lock(&guard);
-    if (users > 0 && --users == 0) current = NULL;
+    if (users > 0) users--;
     pthread_mutex_unlock(&guard);
 }
 
-event_t *GetCallbackEvent(void) { return begin_event; }
-event_t *GetEndCallbackEvent(void) { return end_event; }
-uint32_t *GetCallbackInfo(void) { return current; }
-void SetCallbackReturnValue(int value) { answer = value; }
+void *GetCallbackEvent(void) { return &begin_event; }
+void *GetEndCallbackEvent(void) { return &end_event; }
+
+uint32_t *GetCallbackInfo(void)
+{
+    uint32_t *info;
+    pthread_mutex_lock(&guard);
+    info = current;
+    pthread_mutex_unlock(&guard);
+    return info;
+}
+
+void SetCallbackReturnValue(int value)
+{
+    pthread_mutex_lock(&guard);
+    if (current) {
+        answer = value;
+        answered = 1;
+        current = NULL;
+    }
+    pthread_mutex_unlock(&guard);
+}
 
 /* Runs on the capturing thread: the managed callback thread answers in between. */
 static int bridge(uint32_t *info)
 {
-    if (!begin_event) return 0;
-    answer = 0;
-    current = info;
-    SignalEvent(begin_event);
-    WaitForEvent(end_event);
-    current = NULL;
-    return answer;
+    int r = 0;
+    pthread_mutex_lock(&guard);
+    if (users > 0) {
+        current = info;
+        answered = 0;
+        begin_pending = 1;
+        pthread_cond_broadcast(&changed);
+        while (!answered || !end_pending) pthread_cond_wait(&changed, &guard);
+        end_pending = 0;
+        r = answer;
+    }
+    pthread_mutex_unlock(&guard);
+    return r;
 }
 
 int EBC_CaptureTemplate(void **tpl, unsigned id, unsigned user) { return EB_CaptureTemplate(tpl, id, user, bridge); }
