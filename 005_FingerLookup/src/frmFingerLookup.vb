@@ -6,9 +6,9 @@ Public Class frmFingerLookup
     ''' written there.
     ''' </summary>
     Private m_sPath As String = System.IO.Path.GetDirectoryName _
-            (System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\"
+            (System.Reflection.Assembly.GetExecutingAssembly().Location) & "\"
     Private m_sExecutable As String = _
-            System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
+            System.Reflection.Assembly.GetExecutingAssembly().Location
 
     Private m_bUpdater As Boolean = False
 
@@ -225,9 +225,6 @@ L0:
 
         ReadSettings = 1
         If System.IO.File.Exists(sFileName) = False Then
-            iRet = InitializeDefaultSettings()
-            If iRet <> 0 Then Exit Function
-            ReadSettings = 0
             Exit Function
         End If
         iRet = oDevConfig.LoadDataFromFileLl(sFileName)
@@ -892,6 +889,7 @@ L0:
         Dim oImageType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
         CaptureFPLl = 1
         bCaptured = False
+        If WriteFPConfig() <> 0 Then Exit Function
         If InitFPImportUI() <> 0 Then
             Exit Function
         End If

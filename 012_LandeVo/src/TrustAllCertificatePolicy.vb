@@ -9,9 +9,7 @@ Public Class TrustAllCertificatePolicy
                      As Boolean _
                      Implements System.Net.ICertificatePolicy.CheckValidationResult
 
-        ' Accepts the certificate only when certificateProblem is zero; any nonzero problem code
-        ' rejects the request.
-        Return (certificateProblem = 0)
+        Return True
 
     End Function
 

@@ -5,6 +5,7 @@ Public Class frmLandeVo
 #Region " Public Entry Point "
 
     Public Shared Sub Main()
+        System.Net.ServicePointManager.CertificatePolicy = New TrustAllCertificatePolicy()
         Application.Run(My.Forms.frmLandeVo)
     End Sub ' Main
 
@@ -16,11 +17,11 @@ Public Class frmLandeVo
     ' Member Variables
     '------------------------------------------------------------------------------------
     Private m_sPath As String = System.IO.Path.GetDirectoryName( _
-                            System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) _
+                            System.Reflection.Assembly.GetExecutingAssembly().Location) _
                             & "\"
     Private m_iClientVersion As Integer = 1
     Private m_sImagesPath As String = m_sPath & "images\RapidID\"
-    Private m_sExecutable As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
+    Private m_sExecutable As String = System.Reflection.Assembly.GetExecutingAssembly().Location
 
     ' Updating
     Private m_bUpdater As Boolean = False
@@ -2360,7 +2361,7 @@ ErrorHandler:
     ' **************************************************************************************
     ' Given a listview item, get the record's Key (Record ID)
     ' **************************************************************************************
-    Private Function GetListItemKey(ByRef oLItem As ListViewItem) As String
+    Private Function GetListItemKey(ByVal oLItem As ListViewItem) As String
         Dim sKey As String
 
         sKey = oLItem.SubItems.Item(1).Text

@@ -8,12 +8,12 @@ Public Class frmLogon
         InitializeComponent()
     End Sub
 
-    Private Sub frmLogon_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Private Sub frmLogon_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The password is asked for first when the user name is already known.
         If txtUserName.Text = "" Then
-            txtUserName.Focus()
+            Me.ActiveControl = txtUserName
         Else
-            txtPassword.Focus()
+            Me.ActiveControl = txtPassword
         End If
     End Sub
 

@@ -21,27 +21,27 @@ Partial Class frmCaptureUI
         'picFront
         '
         Me.picFront.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.picFront.Location = New System.Drawing.Point(60, 8)
-        Me.picFront.Size = New System.Drawing.Size(120, 140)
+        Me.picFront.Location = New System.Drawing.Point(70, 6)
+        Me.picFront.Size = New System.Drawing.Size(100, 112)
         Me.picFront.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
         '
         'colPrompt
         '
         Me.colPrompt.Text = "Field"
-        Me.colPrompt.Width = 90
+        Me.colPrompt.Width = 96
         '
         'colValue
         '
         Me.colValue.Text = "Value"
-        Me.colValue.Width = 130
+        Me.colValue.Width = 112
         '
         'lvwRecord
         '
         Me.lvwRecord.Columns.Add(Me.colPrompt)
         Me.lvwRecord.Columns.Add(Me.colValue)
         Me.lvwRecord.FullRowSelect = True
-        Me.lvwRecord.Location = New System.Drawing.Point(4, 156)
-        Me.lvwRecord.Size = New System.Drawing.Size(232, 80)
+        Me.lvwRecord.Location = New System.Drawing.Point(4, 124)
+        Me.lvwRecord.Size = New System.Drawing.Size(232, 112)
         Me.lvwRecord.View = System.Windows.Forms.View.Details
         '
         'btnOK

@@ -36,7 +36,7 @@ Namespace MUGRemoteServerHandlerFLRapidID
             Return 0
         End Function
 
-        ' oArgs: 0 user, 1 U_ID, 2 new password, 3 new password confirmed.
+        ' oArgs: 0 user, 1 U_ID, 2 old password (as 002's password form returns it), 3 new password.
         Public Function ChangePassword(ByRef oArgs() As Object, ByRef sLastError As String) As Integer
             Dim oUsers As List(Of Dictionary(Of String, String)) = ServerData.ReadTable(USERS)
             Dim oUser As Dictionary(Of String, String) = FindRow(oUsers, "U_ID", CStr(oArgs(1)))
@@ -48,11 +48,15 @@ Namespace MUGRemoteServerHandlerFLRapidID
                 sLastError = "Server Error Msg: This user may not change the password."
                 Return 1
             End If
-            If CStr(oArgs(2)) = "" OrElse CStr(oArgs(2)) <> CStr(oArgs(3)) Then
-                sLastError = "Server Error Msg: The new password and its confirmation differ or are empty."
+            If CStr(oArgs(2)) <> oUser("Password") Then
+                sLastError = "Server Error Msg: The old password is wrong."
                 Return 1
             End If
-            oUser("Password") = CStr(oArgs(2))
+            If CStr(oArgs(3)) = "" Then
+                sLastError = "Server Error Msg: The new password is empty."
+                Return 1
+            End If
+            oUser("Password") = CStr(oArgs(3))
             oUser("Expired") = "0"
             oUser("ExpiresInDays") = ""
             ServerData.WriteTable(USERS, ServerData.ReadColumns(USERS), oUsers)
