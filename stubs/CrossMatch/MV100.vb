@@ -2,8 +2,9 @@
 ' fingerprint device, with only the members that the capture dialogs 001 (mugshot) and 006
 ' (fingerprint) use. The frame is read from the image file named by the environment variable
 ' MV100_IMAGE (any format System.Drawing reads; made grey and fitted to the sensor's frame), else a
-' generated grey ridge pattern. While the device is initialized, the arrow keys and Enter on its
-' parent form stand for its Up/Down/Left/Right/Middle buttons.
+' generated grey ridge pattern. While the device is initialized and its parent form is shown, the
+' arrow keys and Enter stand for its Up/Down/Left/Right/Middle buttons (006: Up = Live/Freeze;
+' 001: Left = Live/Freeze).
 Imports System.Drawing.Imaging
 Imports System.Runtime.InteropServices
 

@@ -4,13 +4,35 @@ Imports MUGPDAIFImportUI
 ' The MV100 capture dialogs (006 frmFingerImport, 001 frmImageImport) driven through their own
 ' buttons, with the CrossMatch stand-in's generated frame.
 Public Class CaptureDialogTests
-    Implements IClassFixture(Of ServerFixture)
+    Implements IClassFixture(Of ServerFixture), IDisposable
 
     Private ReadOnly m_oServer As ServerFixture
+    Private ReadOnly m_oBoxTimer As New Timer With {.Interval = 100}
     Private m_sMessage As String
 
+    ' Any message box is read into m_sMessage and closed, so that no test waits on one.
     Public Sub New(ByVal oServer As ServerFixture)
         m_oServer = oServer
+        AddHandler m_oBoxTimer.Tick, Sub()
+                                         For Each oForm As Form In Application.OpenForms
+                                             If oForm.GetType().Name = "MessageBoxForm" Then
+                                                 m_sMessage = oForm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oForm)
+                                                 oForm.Close()
+                                                 Exit For
+                                             End If
+                                         Next
+                                     End Sub
+        m_oBoxTimer.Start()
+    End Sub
+
+    ' Closes what the test left open (dialogs, status windows) for the tests that follow.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_oBoxTimer.Dispose()
+        Dim oForms(Application.OpenForms.Count - 1) As Form
+        CType(Application.OpenForms, ICollection).CopyTo(oForms, 0)
+        For Each oForm As Form In oForms
+            oForm.Dispose()
+        Next
     End Sub
 
     Private Shared Function Member(ByVal f As Form, ByVal sName As String) As Object
@@ -19,41 +41,31 @@ Public Class CaptureDialogTests
         Return f.GetType().GetField(sName, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)
     End Function
 
-    Private Shared Sub PumpUntil(ByVal oDone As Func(Of Boolean))
+    Private Sub PumpUntil(ByVal oDone As Func(Of Boolean))
         Dim dEnd As Date = Date.Now.AddSeconds(20)
-        While Not oDone() AndAlso Date.Now < dEnd
+        While Not oDone() AndAlso m_sMessage Is Nothing AndAlso Date.Now < dEnd
             Application.DoEvents()
             Threading.Thread.Sleep(10)
         End While
-        Assert.True(oDone())
+        Assert.True(oDone(), m_sMessage)
     End Sub
 
     ' Shows the dialog, waits for its start, then Live and Freeze.
-    Private Shared Sub Capture(ByVal f As Form)
+    Private Sub Capture(ByVal f As Form)
         Dim btnAction As Button = Member(f, "btnAction"), btnOK As Button = Member(f, "btnOK")
+        m_sMessage = Nothing
         f.Show()
-        PumpUntil(Function() btnAction.Enabled)
+        PumpUntil(Function() Member(f, "m_bCameraInited") AndAlso btnAction.Enabled)
         btnAction.PerformClick()
         PumpUntil(Function() btnAction.Text = "Freeze")
         btnAction.PerformClick()
         PumpUntil(Function() btnOK.Enabled)
+        Assert.Null(m_sMessage)
     End Sub
 
-    ' Clicks OK; a message box it shows is read into m_sMessage and closed.
     Private Sub ClickOK(ByVal f As Form)
         m_sMessage = Nothing
-        Dim oTimer As New Timer With {.Interval = 100, .Enabled = True}
-        AddHandler oTimer.Tick, Sub()
-                                    For Each oForm As Form In Application.OpenForms
-                                        If oForm.GetType().Name = "MessageBoxForm" Then
-                                            m_sMessage = oForm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oForm)
-                                            oForm.Close()
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
         CType(Member(f, "btnOK"), Button).PerformClick()
-        oTimer.Dispose()
     End Sub
 
     Private Shared Function Folder(ByVal f As Form) As String

@@ -15,12 +15,15 @@ Public Class ElviZoTests
     ' was still open after the last step (it is then closed).
     Private Function Drive(Of T As Form)(ByVal oShow As Action, ByVal sMessages As List(Of String), ByVal ParamArray oSteps() As Action(Of T)) As Boolean
         Dim iStep As Integer = 0, bBusy As Boolean = False, bOpen As Boolean = False
-        Dim oTimer As New Timer With {.Interval = 50}
+        Dim oTimer As New Timer With {.Interval = 50}, oBoxTimer As New Timer With {.Interval = 50}
+        ' Two timers, as a timer does not tick again while its own Tick shows a message box.
+        AddHandler oBoxTimer.Tick, Sub()
+                                       For Each oBox As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) Not TypeOf f Is T).ToArray()
+                                           sMessages.Add(CStr(oBox.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oBox)))
+                                           oBox.Close()
+                                       Next
+                                   End Sub
         AddHandler oTimer.Tick, Sub()
-                                    For Each oBox As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) Not TypeOf f Is T).ToArray()
-                                        sMessages.Add(CStr(oBox.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oBox)))
-                                        oBox.Close()
-                                    Next
                                     Dim oForm As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
                                     If bBusy OrElse oForm Is Nothing OrElse Not oForm.Visible Then Exit Sub
                                     bBusy = True
@@ -28,9 +31,9 @@ Public Class ElviZoTests
                                     iStep += 1
                                     bBusy = False
                                 End Sub
-        oTimer.Start()
+        oTimer.Start() : oBoxTimer.Start()
         oShow.Invoke()
-        oTimer.Dispose()
+        oTimer.Dispose() : oBoxTimer.Dispose()
         Return bOpen
     End Function
 
