@@ -383,8 +383,12 @@ ErrorHandler:
                     oPicture = New PictureBox()
                     oPicture.Size = New Size(160, 160)
                     oPicture.SizeMode = PictureBoxSizeMode.Zoom
-                    oPicture.Image = Image.FromStream(New MemoryStream(CType(oRow(i), Byte())))
-                    oPanel.Controls.Add(oPicture)
+                    oPicture.Image = Me.ToImage(CType(oRow(i), Byte()))
+                    If oPicture.Image Is Nothing Then
+                        oLabel.Text &= " " & CType(oRow(i), Byte()).Length & " bytes"
+                    Else
+                        oPanel.Controls.Add(oPicture)
+                    End If
                 End If
             ElseIf bShowEmptyFields Or CStr(oRow(i)) <> "" Then
                 oLabel = New Label()
@@ -406,6 +410,15 @@ ErrorHandler:
         Me.m_sLastError = "Error (" & Me.GetType().ToString() & ".DisplayRecordByKey): " & _
             Err.Number & " - " & Err.Description
         Return 1
+    End Function
+
+    ' The image the bytes hold, or Nothing where System.Drawing can not read them (a WSQ print)
+    Private Function ToImage(ByVal bData() As Byte) As Image
+        Try
+            Return Image.FromStream(New MemoryStream(bData))
+        Catch
+            Return Nothing
+        End Try
     End Function
 
     ' The position of the row with this key, else -1 with LastError set
