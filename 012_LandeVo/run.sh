@@ -5,7 +5,6 @@
 # IExplore.exe (stubs/browser), the browser stand-in that SORWA starts.
 cd "$(dirname "$0")/.."
 PORT="${1:-8087}"
-if [ -d bin/server/data ] && [ ! -d bin/server/data/rapidid ]; then cp -r stubs/server/data/rapidid bin/server/data/; fi
 stubs/server/run.sh "$PORT" & SERVER=$!
 trap 'kill $SERVER' EXIT
 sleep 2

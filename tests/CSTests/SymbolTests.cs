@@ -82,11 +82,15 @@ public class SymbolTests
             Form form = Application.OpenForms.OfType<MUGPDAFingerSelect.frmFingerSelect>().FirstOrDefault();
             if (form == null) return;
             timer.Stop();
-            ListBox list = form.Controls.OfType<ListBox>().Single();
-            offered.AddRange(list.Items.Cast<object>().Select(i => i.ToString().Substring(0, 2)));
-            preselected = list.SelectedIndex;
-            list.SelectedIndex = 0;
-            form.Controls.OfType<Button>().Single(b => b.Text == "OK").PerformClick();
+            try
+            {
+                ListBox list = form.Controls.OfType<ListBox>().Single();
+                offered.AddRange(list.Items.Cast<object>().Select(i => i.ToString().Substring(0, 2)));
+                preselected = list.SelectedIndex;
+                list.SelectedIndex = 0;
+                form.Controls.OfType<Button>().Single(b => b.Text == "OK").PerformClick();
+            }
+            finally { form.Close(); }
         };
         timer.Start();
 

@@ -27,7 +27,11 @@ Public Class BackgroundWorkerTests
                                                  oForm.Close()
                                              End Sub
         AddHandler oForm.Shown, Sub(s, e) oOk.RunWorkerAsync()
+        Dim oTimeout As New Timer With {.Interval = 10000}
+        AddHandler oTimeout.Tick, Sub(s, e) oForm.Close()
+        oTimeout.Start()
         Application.Run(oForm)
+        oTimeout.Dispose()
 
         Assert.NotEqual(iUIThread, iWorkThread)
         Assert.Equal(New Integer() {iUIThread, iUIThread}, oThreads.ToArray())

@@ -47,7 +47,9 @@ Public Class FPSTests
         Assert.Equal(0, m_oComm.FPSSearch(oPrint1, 7, oPrint2, 0, "PDA42", "DEV42", "officer1", sSearchId))
         Assert.Equal(0, m_oComm.FPSSearchStatus(sSearchId, bSearching, iHits))
         Assert.True(bSearching)
-        While bSearching
+        Dim iTries As Integer = 0
+        While bSearching AndAlso iTries < 40
+            iTries += 1
             Threading.Thread.Sleep(500)
             Assert.Equal(0, m_oComm.FPSSearchStatus(sSearchId, bSearching, iHits))
         End While

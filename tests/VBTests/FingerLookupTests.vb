@@ -46,9 +46,9 @@ Public Class FingerLookupTests
                     If oForm Is m_oForm OrElse Not oForm.Visible Then Continue For
                     If oForm.GetType().Name = "frmLogon" Then
                         CType(oForm.GetType().GetProperty("txtUserName", PRIVATE_MEMBER).GetValue(oForm, Nothing), TextBox).Text = "officer1"
-                        CType(oForm.GetType().GetProperty("txtPassword", PRIVATE_MEMBER).GetValue(oForm, Nothing), TextBox).Text = sPasswords(iNext)
+                        CType(oForm.GetType().GetProperty("txtPassword", PRIVATE_MEMBER).GetValue(oForm, Nothing), TextBox).Text = sPasswords(Math.Min(iNext, sPasswords.Length - 1))
                         iNext += 1
-                        oForm.DialogResult = DialogResult.OK
+                        oForm.DialogResult = If(iNext > sPasswords.Length, DialogResult.Cancel, DialogResult.OK)
                     ElseIf oForm.GetType().Name = "MessageBoxForm" Then
                         sMessages.Add(CStr(oForm.GetType().GetField("msgbox_text", PRIVATE_MEMBER).GetValue(oForm)))
                         oForm.Close()

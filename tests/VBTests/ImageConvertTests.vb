@@ -3,7 +3,7 @@ Imports MUGPDAIFImportUI
 ' 003 clsMUGPDAImageConvert.ConvertImage through the native ImageConvert stand-in.
 Public Class ImageConvertTests
 
-    ' A 40x30 BMP at <base>.bmp (the callers write ".bmp" and ConvertImage asks for ".BMP"); returns <base>.
+    ' A 40x30 BMP at <base>.bmp (ConvertImage asks for ".BMP": one file on the device); returns <base>.
     Private Function MakeBmp() As String
         Dim sBase As String = Path.Combine(Path.GetTempPath(), "ic" & Guid.NewGuid().ToString("N"))
         Using oBmp As New System.Drawing.Bitmap(40, 30)

@@ -8,7 +8,7 @@
  *   "P5\n# ppi <ppi> bitrate <bitrate>\n<width> <height>\n255\n" then width*height bytes, top row first.
  *
  * Paths are taken as Windows CE took them: '\' separates folders and names match whatever their case
- * (the callers write "x.bmp" and pass "x.BMP"), like MONO_IOMAP=all does for the managed code.
+ * (as on the device, "x.bmp" and "x.BMP" are one file), like MONO_IOMAP=all does for the managed code.
  * Both read uncompressed BMPs of 1, 4, 8, 24 or 32 bits per pixel. Return codes: 0 success,
  * 1 source not opened/read, 2 not a BMP this reads, 3 destination not written, 4 bad arguments.
  */
