@@ -49,6 +49,10 @@ Public Class frmFingerLookup
     ''' Set when the logon path has already told the user why it stopped.
     ''' </summary>
     Private m_bLogonError As Boolean = False
+    ''' <summary>
+    ''' Set after a successful logon; only then does an exit save the settings.
+    ''' </summary>
+    Private m_bLoggedOn As Boolean = False
     Private m_sLastError As String
 
     Private Sub frmFingerLookup_Load(ByVal sender As System.Object, _
@@ -166,6 +170,7 @@ L0:
             Exit Function
         End If
         ' Settings are saved here only after a successful logon.
+        m_bLoggedOn = True
         iRet = SaveSettings()
         If iRet <> 0 Then
             Exit Function
@@ -716,12 +721,12 @@ L0:
 
     Private Sub btnExit_Click(ByVal sender As System.Object, _
             ByVal e As System.EventArgs) Handles btnExit.Click
-        ' Ignored while a search is running. SaveSettings is called on every exit path, including
-        ' failed starts, and its result is not checked.
+        ' Ignored while a search is running. SaveSettings is called on every exit after a successful
+        ' logon, and its result is not checked. An exit before one saves nothing.
         If btnExit.Enabled = False Then
             Exit Sub
         End If
-        SaveSettings()
+        If m_bLoggedOn Then SaveSettings()
         DeInitFPImportUI()
         System.Windows.Forms.Application.Exit()
     End Sub

@@ -28,7 +28,8 @@ End Class
 
 ''' <summary>
 ''' Talks to the server's MUGRemoteService at CommURL: stored procedures, images and prints, and the
-''' connection test. Each call returns 0 on success, else 1 with the reason in LastError.
+''' connection test. Each call returns 0 on success, else 1 with the reason in LastError
+''' (ExecuteProcedure raises a failure of the service call).
 ''' </summary>
 Public Class clsMUGPDACommXML
 
@@ -57,8 +58,11 @@ Public Class clsMUGPDACommXML
         End Get
     End Property
 
+    ''' <summary>
+    ''' A failure of the service call itself is raised to the caller; a procedure the server could
+    ''' not run returns 1 with the reason in LastError.
+    ''' </summary>
     Public Function ExecuteProcedure(ByVal sProcedure As String, ByVal bReturnsRows As Boolean, ByVal bReturnValue As Boolean, ByVal eReturnType As return_type, ByVal oParams As Collection) As Integer
-        On Error GoTo L0
         Dim oSent(oParams.Count - 1) As Object
         Dim i As Integer = 0
         For Each oParam As clsCommDBParam In oParams
@@ -70,9 +74,6 @@ Public Class clsMUGPDACommXML
         If Request("ExecuteProcedure", oArgs) <> 0 Then Return 1
         m_sReturnValue = CStr(oArgs(5))
         Return 0
-L0:
-        m_sLastError = "clsMUGPDACommXML.ExecuteProcedure: " & Err.Description
-        Return 1
     End Function
 
     Public Function SaveImage(ByVal sSite As String, ByVal sSI_ID As String, ByVal sUserName As String, _

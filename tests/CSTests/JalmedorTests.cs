@@ -41,6 +41,19 @@ public class JalmedorTests
 	}
 
 	[Fact]
+	public void EveryFingerEnrollsAndMatchesEachTime()
+	{
+		for (var finger = EB.FingerIDs.RIGHT_THUMB; finger <= EB.FingerIDs.LEFT_LITTLE; finger++)
+			for (int i = 0; i < 10; i++)
+			{
+				EB.Template enrolled, captured;
+				Assert.Equal(finger + ": OK", finger + ": " + EB.EnrollTemplate(out enrolled, finger, n => 0, 0));
+				Assert.Equal(EB.ReturnValues.OK, EB.CaptureTemplate(out captured, finger, n => 0, 0));
+				Assert.Equal(finger + ": OK", finger + ": " + EB.VerifyMatchTemplate(captured, enrolled));
+			}
+	}
+
+	[Fact]
 	public void CallbackCancelsTheCaptureFromItsOwnThread()
 	{
 		EB.Template template;

@@ -56,8 +56,7 @@ Public Class CommXMLTests
         Dim bConnected As Boolean, sStatus As String = ""
         Assert.Equal(1, oComm.TestConnection(bConnected, sStatus))
         Assert.Contains("clsMUGPDACommXML.TestConnection: Error: ConnectFailure (Connection refused)", oComm.LastError)
-        Assert.Equal("1:", RunPassword(oComm, "UserPasswordVerify", "SITE1", "officer2", "secret2"))
-        Assert.Contains("ExecuteProcedure", oComm.LastError)
+        Assert.Contains("ConnectFailure", Record.Exception(Function() RunPassword(oComm, "UserPasswordVerify", "SITE1", "officer2", "secret2")).Message)
         Assert.Equal(1, oComm.SaveImage("S", "", "", "", "", "", "", "", "", "", "", "JPEG", False, New Byte() {1}))
         Assert.Contains("SaveImage", oComm.LastError)
         Assert.Equal(1, oComm.EnrollFingerprint("S", "", "", "", "", "", "", "", "", "", "", "RI", "WSQ", New Byte() {1}))

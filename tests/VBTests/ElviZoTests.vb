@@ -26,6 +26,8 @@ Public Class ElviZoTests
         AddHandler oTimer.Tick, Sub()
                                     Dim oForm As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
                                     If bBusy OrElse oForm Is Nothing OrElse Not oForm.Visible Then Exit Sub
+                                    ' frmPassword's Load pumps messages (DoEvents) before it fills the form: wait until Load has returned.
+                                    If New Diagnostics.StackTrace().GetFrames().Any(Function(x) x.GetMethod().Name = "OnLoad") Then Exit Sub
                                     bBusy = True
                                     If iStep < oSteps.Length Then oSteps(iStep).Invoke(oForm) Else bOpen = True : oForm.Close()
                                     iStep += 1
@@ -84,6 +86,19 @@ Public Class ElviZoTests
         Assert.Equal("", sOldLeft)
         Assert.StartsWith("The new passwords do not match", sMessages(2))
         Assert.Contains("officer1,secret1,", ServerFile("users.csv"))
+    End Sub
+
+    <Fact> Public Sub AStoppedServerShowsItsErrorAndCountsNoFailure()
+        Dim oForm As frmPassword = NewForm("officer1"), sMessages As New List(Of String)
+        oForm.CommURL = "http://127.0.0.1:" & ServerFixture.FreePort() & "/MUGRemoteServer/MUGRemoteService.asmx"
+        Assert.True(Drive(Of frmPassword)(AddressOf oForm.Display, sMessages,
+                          Sub(f) TypeAndOK(f, "secret1", "n1", "n1"), Sub(f) TypeAndOK(f, "secret1", "n1", "n1"),
+                          Sub(f) TypeAndOK(f, "secret1", "n1", "n1"), Sub(f) f.CommURL = m_oServer.ServiceUrl,
+                          Sub(f) TypeAndOK(f, "wrong", "n1", "n1")))
+        Assert.Equal(4, sMessages.Count)
+        Assert.All(sMessages.Take(3), Sub(s) Assert.StartsWith("frmPassword.VerifyUser: ", s))
+        Assert.Contains("ConnectFailure", sMessages(0))
+        Assert.Equal("Please verify Username and Old Password", sMessages(3))
     End Sub
 
     <Fact> Public Sub Display2ReturnsTypedPasswordsOnOKOnly()

@@ -229,7 +229,9 @@ int EB_SaveImage(const char *filename, const uint8_t *img, int format)
 static unsigned next_random(unsigned *s) { *s = *s * 1103515245u + 12345u; return (*s >> 16) & 0x7fff; }
 
 /* One frame of finger `id`: the chosen file or a pattern of ridges (period 9 px) whose cores and
-   their pull come from the finger ID; shifted by up to 3 px and noised per capture. */
+   their pull come from the finger ID; the pulls (0.4 to 0.8) are of one sign, so that they never
+   cancel over a wide area and the ridges stay about 6 to 20 px apart over most of the print, as in a
+   real one. Shifted by up to 3 px and noised per capture. */
 static int sense(unsigned id, uint8_t **out)
 {
     const char *file = getenv("EB_SENSOR_IMAGE");
@@ -252,7 +254,8 @@ static int sense(unsigned id, uint8_t **out)
     for (x = 0; x < 2; x++) {
         cx[x] = 40 + next_random(&fs) % 176;
         cy[x] = 60 + next_random(&fs) % 240;
-        k[x] = (next_random(&fs) % 2 ? 1 : -1) * (0.5 + (next_random(&fs) % 100) / 100.0);
+        next_random(&fs); /* unused draw: keeps the later draws, and so each finger's cores, as they are */
+        k[x] = 0.4 + (next_random(&fs) % 100) / 250.0;
     }
     for (y = 0; y < h; y++)
         for (x = 0; x < w; x++) {
