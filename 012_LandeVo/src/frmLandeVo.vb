@@ -25,6 +25,7 @@ Public Class frmLandeVo
 
     ' Updating
     Private m_bUpdater As Boolean = False
+    Private m_bSettingsRead As Boolean = False ' An exit before the settings were read saves none
     Private m_sMUURL As String = ""
     Private Const m_sMUAppName As String = "MUGPDAWkst"
 
@@ -176,7 +177,7 @@ Public Class frmLandeVo
 
         Me.TimerSubmit.Enabled = False
         Me.m_oConnectivityCheck.Disabled = True
-        If Me.IsDeviceRegistered() And Not m_bUpdater Then Me.SaveSettings()
+        If Me.IsDeviceRegistered() And Not m_bUpdater And m_bSettingsRead Then Me.SaveSettings()
 
         If Not Me.m_oDB Is Nothing Then
             If Not Me.m_oDB.SaveXMLDB() = 0 Then
@@ -452,6 +453,7 @@ ErrorHandler:
 
         ' READ SETTINGS (FROM SERVER)
         iRetFromFunc = Me.ReadSettings()
+        Me.m_bSettingsRead = True ' From here on an exit saves them
         If iRetFromFunc <> 0 Then
             ' Just default the values
             Me.m_sRFPCode = "003"
@@ -910,6 +912,7 @@ ErrorHandler:
             "ChangePassword", oNewPasswordData, Me.m_sLastError)
         If Not iRetFromFunc = 0 Then
             Me.m_sLastError = "Change Password failed: " & vbNewLine & vbNewLine & Me.m_sLastError
+            Me.m_oMUGPDADisplayStatus.HideStatus()
             Return iRetError
         End If
         bPasswordChanged = True
@@ -3631,21 +3634,16 @@ ErrorHandler:
                 Me.m_sLastError = "Missing file for transaction (" & sFileName & ")."
                 Return iRetError
             End If
-        Else ' Create the filename
+        ElseIf Me.GetByteArrLength(oFileBytes) > 0 Then ' Create the filename
             sFileName = sGUID & ".fp2.bmp"
             iRetFromFunc = Me.m_oDB.SetFieldValue("Print02FileName", sFileName, oDataRow)
             If Not iRetFromFunc = 0 Then
                 Me.m_sLastError = Me.m_oDB.LastError()
                 Return iRetError
             End If
-            If Me.GetByteArrLength(oFileBytes) > 0 Then
-                iRetFromFunc = Me.WriteFile(Me.m_sImagesPath & sFileName, oFileBytes)
-                If Not iRetFromFunc = 0 Then Return iRetError
-            Else
-                Me.m_sLastError = "Missing print and file for transaction."
-                Return iRetError
-            End If
-        End If
+            iRetFromFunc = Me.WriteFile(Me.m_sImagesPath & sFileName, oFileBytes)
+            If Not iRetFromFunc = 0 Then Return iRetError
+        End If ' No second print and no file (a Match captures one print): sent without one
 
         ' Deal with the front image
         sFileName = ""

@@ -110,6 +110,7 @@ Partial Class frmReviewTransaction
         '
         'cboDescription
         '
+        Me.cboDescription.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboDescription.Location = New System.Drawing.Point(3, 68)
         Me.cboDescription.Name = "cboDescription"
         Me.cboDescription.Size = New System.Drawing.Size(234, 22)

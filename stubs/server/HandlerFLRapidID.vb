@@ -123,7 +123,9 @@ Namespace MUGRemoteServerHandlerFLRapidID
         ' 6 hardware, 7 RFP code, 8 settings, 9 the row's field names (",Name,Name,..."), 10 the row
         ' (Object(), prints as bytes). The row comes back with TCN, Message and the fields of the
         ' enrolled record one of whose prints equals a submitted print ("NO HIT" when none does);
-        ' RISC fields only for a RISC RFP.
+        ' RISC fields only for a RISC RFP. For a Match (settings starting with "2") the record's
+        ' field of the row's match key (SID, DOC or FBI, the one the row holds) must also equal the
+        ' row's value.
         Public Function SubmitAndWaitVersion300(ByRef oArgs() As Object, ByRef sLastError As String) As Integer
             Dim oUsers As List(Of Dictionary(Of String, String)) = ServerData.ReadTable(USERS)
             Dim oUser As Dictionary(Of String, String) = FindRow(oUsers, "U_ID", CStr(oArgs(0)))
@@ -148,7 +150,15 @@ Namespace MUGRemoteServerHandlerFLRapidID
             End If
             Dim bRISC As Boolean = Array.IndexOf(s_sRISCRFPs, CStr(oArgs(7))) >= 0
             Dim oFields As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-            Dim sRecord As String = FindRecord(oPrints)
+            Dim sMatchKey As String = Nothing, sMatchValue As String = Nothing
+            If CStr(oArgs(8)).StartsWith("2") Then
+                sMatchKey = ""
+                For Each sKey As String In New String() {"SID", "DOC", "FBI"}
+                    Dim iKey As Integer = Array.IndexOf(sNames, sKey)
+                    If iKey >= 0 AndAlso CStr(oRow(iKey)) <> "" Then sMatchKey = sKey : sMatchValue = CStr(oRow(iKey)) : Exit For
+                Next
+            End If
+            Dim sRecord As String = FindRecord(oPrints, sMatchKey, sMatchValue)
             If sRecord <> "" Then
                 For Each oField As Dictionary(Of String, String) In ServerData.ReadTable("rapidid/records/" & sRecord & "/fields.csv")
                     oFields(oField("Field")) = oField("Value")
@@ -196,12 +206,17 @@ Namespace MUGRemoteServerHandlerFLRapidID
         End Function
 
         ' The name of the records/ folder holding a print file whose bytes equal one of oPrints, else "".
-        Private Function FindRecord(ByVal oPrints As List(Of Byte())) As String
+        ' With a match key (a Match), only a record whose fields.csv gives that key the match value.
+        Private Function FindRecord(ByVal oPrints As List(Of Byte()), ByVal sMatchKey As String, ByVal sMatchValue As String) As String
             Dim sRecords As String = Path.Combine(ServerData.Folder, "rapidid/records")
             If Not Directory.Exists(sRecords) Then Return ""
             Dim sDirs() As String = Directory.GetDirectories(sRecords)
             Array.Sort(sDirs)
             For Each sDir As String In sDirs
+                If sMatchKey IsNot Nothing Then
+                    Dim oKey As Dictionary(Of String, String) = FindRow(ServerData.ReadTable("rapidid/records/" & Path.GetFileName(sDir) & "/fields.csv"), "Field", sMatchKey)
+                    If oKey Is Nothing OrElse String.Compare(oKey("Value"), sMatchValue, True) <> 0 Then Continue For
+                End If
                 For Each sFile As String In Directory.GetFiles(sDir)
                     If String.Compare(Path.GetExtension(sFile), ".csv", True) = 0 Then Continue For
                     Dim oBytes() As Byte = File.ReadAllBytes(sFile)

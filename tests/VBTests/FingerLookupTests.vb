@@ -74,36 +74,12 @@ Public Class FingerLookupTests
         Assert.Equal(True, Field("m_bLogonError"))
     End Sub
 
-    ' Starts FingerLookup as its program does (its main form in a message loop of its own) and
-    ' answers each dialog and message box with OK (the URL prompt's text unchanged); gives each one's type and text (a message box's message).
-    Private Shared Function Start() As List(Of String)
-        Dim sSeen As New List(Of String)
-        Dim oThread As New Threading.Thread(
-            Sub()
-                Dim oTimer As New Timer With {.Interval = 50}
-                AddHandler oTimer.Tick,
-                    Sub()
-                        For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                            If Not oForm.Visible OrElse Not oForm.Modal Then Continue For
-                            Dim oText As FieldInfo = oForm.GetType().GetField("msgbox_text", PRIVATE_MEMBER)
-                            sSeen.Add(oForm.GetType().Name & ": " & If(oText Is Nothing, oForm.Text, oText.GetValue(oForm)))
-                            oForm.DialogResult = DialogResult.OK
-                        Next
-                    End Sub
-                oTimer.Start()
-                Application.Run(New frmFingerLookup)
-                oTimer.Dispose()
-            End Sub)
-        oThread.Start()
-        oThread.Join()
-        Return sSeen
-    End Function
-
     <Fact> Public Sub AStartCancelledAtTheUrlPromptSavesNothingSoTheNextOneAsksAgain()
         Dim sFile As String = Path.Combine(Path.GetDirectoryName(GetType(frmFingerLookup).Assembly.Location), "FingerLookupSettings.info")
         File.Delete(sFile)
         For i As Integer = 1 To 2
-            Assert.Equal(New String() {"Form: Finger Lookup", "MessageBoxForm: Action cancelled."}, Start())
+            ' The URL prompt answered OK on its unchanged text
+            Assert.Equal(New String() {"Form: Finger Lookup", "MessageBoxForm: Action cancelled."}, StartProgram(Function() New frmFingerLookup, DialogResult.OK))
         Next
         Assert.False(File.Exists(sFile))
     End Sub

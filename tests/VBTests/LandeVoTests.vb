@@ -35,18 +35,36 @@ Public Class LandeVoTests
         Assert.Equal(0, oDB.GetFieldValue(sField, Value, oRow))
     End Function
 
-    <Fact>
-    Public Sub SubmitJobSendsAWaitingRecordAndStoresTheServersAnswer()
+    ' The form as DisplayInit leaves it for the submit job: logged on as officer1 on a registered
+    ' device, with RFP 003 and the given settings ("1..." Search, "2..." Match).
+    Private Function SubmitForm(ByRef oDB As MUGPDAXMLDB.clsMUGPDAXMLDB, ByVal sSettings As String) As LandeVo.frmLandeVo
         File.AppendAllText(Path.Combine(m_oServer.DataFolder, "rapidid/devices.csv"), "DEV-1,SER1,FL0370100,FL0370101,MNEM00001,MC75,Unknown,003,officer1,,1" & vbLf)
-        Dim oDB As MUGPDAXMLDB.clsMUGPDAXMLDB = Nothing
-        Dim oForm As LandeVo.frmLandeVo = NewForm(oDB)
+        SubmitForm = NewForm(oDB)
         Dim oRemote As Object = New LandeVo.MUGRemoteServer.MUGRemoteService()
         oRemote.Url = m_oServer.ServiceUrl
         For Each oSet As Object() In New Object()() {New Object() {"m_oRemoteServer", oRemote}, New Object() {"m_sU_ID", "U1001"}, _
-                New Object() {"m_sDeviceIdentifier", "DEV-1"}, New Object() {"m_sRFPCode", "003"}, New Object() {"m_sSettings", "1100111"}}
-            GetType(LandeVo.frmLandeVo).GetField(CStr(oSet(0)), FLAGS).SetValue(oForm, oSet(1))
+                New Object() {"m_sDeviceIdentifier", "DEV-1"}, New Object() {"m_sRFPCode", "003"}, New Object() {"m_sSettings", sSettings}}
+            GetType(LandeVo.frmLandeVo).GetField(CStr(oSet(0)), FLAGS).SetValue(SubmitForm, oSet(1))
         Next
-        CType(GetType(LandeVo.frmLandeVo).GetProperty("m_oConnectivityCheck", FLAGS).GetValue(oForm, Nothing), LandeVo.clsBWConnectivityCheck).Connectivity = True
+        CType(GetType(LandeVo.frmLandeVo).GetProperty("m_oConnectivityCheck", FLAGS).GetValue(SubmitForm, Nothing), LandeVo.clsBWConnectivityCheck).Connectivity = True
+    End Function
+
+    ' Runs the submit job once; gives the record's Status, Message, Result, ReviewDescription and SID.
+    Private Function Submit(ByVal oForm As LandeVo.frmLandeVo, ByVal oDB As MUGPDAXMLDB.clsMUGPDAXMLDB, ByVal lKey As Long) As Object()
+        Dim e As New MUGPDABackgroundWorker.DoWorkEventArgs()
+        Run(oForm, "bwSubmit_DoWork", Nothing, e)
+        Assert.True(CBool(e.Result))
+        Dim oSent() As Object = Nothing
+        oDB.RetrieveRowByKey(lKey, oSent, False)
+        Assert.StartsWith("RID", CStr(Value(oDB, "TCN", oSent)))
+        Assert.Null(Value(oDB, "Print01", oSent))
+        Return New Object() {Value(oDB, "Status", oSent), Value(oDB, "Message", oSent), Value(oDB, "Result", oSent), Value(oDB, "ReviewDescription", oSent), Value(oDB, "SID", oSent)}
+    End Function
+
+    <Fact>
+    Public Sub SubmitJobSendsAWaitingRecordAndStoresTheServersAnswer()
+        Dim oDB As MUGPDAXMLDB.clsMUGPDAXMLDB = Nothing
+        Dim oForm As LandeVo.frmLandeVo = SubmitForm(oDB, "1100111")
         ' A record as Test Prints leaves it: waiting to send, its prints in the images folder
         Dim oRow(oDB.NumFields() - 1) As Object
         oDB.SetFieldValue("Status", "Waiting to send", oRow)
@@ -56,16 +74,76 @@ Public Class LandeVoTests
         Next
         oDB.InsertRow(oRow)
 
-        Dim e As New MUGPDABackgroundWorker.DoWorkEventArgs()
-        Run(oForm, "bwSubmit_DoWork", Nothing, e)
+        Assert.Equal(New Object() {"New response", "HIT", "Hit (VALVARO)", "Needs Review", "FL00012345"}, Submit(oForm, oDB, 1))
+        oForm.Dispose()
+        Directory.Delete(m_sFolder, True)
+    End Sub
 
-        Assert.True(CBool(e.Result))
-        Dim oSent() As Object = Nothing
-        oDB.RetrieveRowByKey(1, oSent, False)
-        Assert.Equal(New Object() {"New response", "HIT", "Hit (VALVARO)", "Needs Review", "FL00012345"}, _
-            New Object() {Value(oDB, "Status", oSent), Value(oDB, "Message", oSent), Value(oDB, "Result", oSent), Value(oDB, "ReviewDescription", oSent), Value(oDB, "SID", oSent)})
-        Assert.StartsWith("RID", CStr(Value(oDB, "TCN", oSent)))
-        Assert.Null(Value(oDB, "Print01", oSent))
+    <Fact>
+    Public Sub MatchRecordsGoWithOnePrintAndHitOnlyWithTheRecordsSID()
+        Dim oDB As MUGPDAXMLDB.clsMUGPDAXMLDB = Nothing
+        Dim oForm As LandeVo.frmLandeVo = SubmitForm(oDB, "2100111")
+        ' Two records as New leaves them with Match: one print and the SID typed in frmMatchData
+        File.Copy(Path.Combine(m_oServer.DataFolder, "rapidid/records/RIDHIT/RIDHIT_7.BMP"), Path.Combine(m_sFolder, "p1.bmp"))
+        For Each sSID As String In New String() {"FL00012345", "FL00099999"}
+            Dim oRow(oDB.NumFields() - 1) As Object
+            oDB.SetFieldValue("Status", "Waiting to send", oRow)
+            oDB.SetFieldValue("Print01FileName", "p1.bmp", oRow)
+            oDB.SetFieldValue("SID", sSID, oRow)
+            oDB.InsertRow(oRow)
+        Next
+
+        Assert.Equal(New Object() {"New response", "HIT", "Hit (VALVARO)", "Needs Review", "FL00012345"}, Submit(oForm, oDB, 1))
+        Assert.Equal(New Object() {"New response", "NO HIT", "No Hit", "No Match", "FL00099999"}, Submit(oForm, oDB, 2))
+        oForm.Dispose()
+        Directory.Delete(m_sFolder, True)
+    End Sub
+
+    <Fact>
+    Public Sub ACancelledLogonOnARegisteredDeviceLeavesTheSettingsAsTheyWere()
+        Dim sBin As String = Path.GetDirectoryName(GetType(LandeVo.frmLandeVo).Assembly.Location)
+        Dim sSettings As String = "RFP: 009" & vbNewLine & "SearchOrMatch: 2" & vbNewLine
+        File.WriteAllText(Path.Combine(sBin, "ServerURL.info"), "Server URL: " & m_oServer.ServiceUrl & vbNewLine)
+        File.WriteAllText(Path.Combine(sBin, "DeviceRegistration.info"), "Agency ORI: FL0370100" & vbNewLine & "Device ORI: FL0370101" & vbNewLine & _
+            "Device Mnemonic: MNEM00001" & vbNewLine & "Serial Number: SER1" & vbNewLine & "Device Identifier: DEV-1" & vbNewLine)
+        File.WriteAllText(Path.Combine(sBin, "Settings.info"), sSettings)
+        Try
+            Assert.Equal(New String() {"frmLogon: Logon"}, StartProgram(Function() New LandeVo.frmLandeVo(), DialogResult.Cancel))
+            Assert.Equal(sSettings, File.ReadAllText(Path.Combine(sBin, "Settings.info")))
+        Finally
+            For Each sFile As String In New String() {"ServerURL.info", "DeviceRegistration.info", "Settings.info"}
+                File.Delete(Path.Combine(sBin, sFile))
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ARefusedPasswordChangeHidesItsStatusWindow()
+        Dim oDB As MUGPDAXMLDB.clsMUGPDAXMLDB = Nothing
+        Dim oForm As LandeVo.frmLandeVo = SubmitForm(oDB, "1100111")
+        For Each oSet As Object() In New Object()() {New Object() {"m_sU_ID", "U1004"}, New Object() {"m_sUserName", "officer4"}, _
+                New Object() {"m_oMUGPDADisplayStatus", New MUGPDADisplayStatus.clsMUGPDADisplayStatus()}}
+            GetType(LandeVo.frmLandeVo).GetField(CStr(oSet(0)), FLAGS).SetValue(oForm, oSet(1))
+        Next
+        ' 002's form answered with the old password and a new one (officer4 may not change it)
+        Dim oTimer As New Timer With {.Interval = 50}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oPassword As ElviZo.frmPassword2 = Application.OpenForms.OfType(Of ElviZo.frmPassword2)().FirstOrDefault()
+                                    If oPassword Is Nothing OrElse Not oPassword.Visible Then Exit Sub
+                                    For Each sBox As String In New String() {"txtOldPassword", "txtNewPassword", "txtConfirmPassword"}
+                                        CType(oPassword.GetType().GetProperty(sBox, FLAGS).GetValue(oPassword, Nothing), TextBox).Text = If(sBox = "txtOldPassword", "secret4", "new4")
+                                    Next
+                                    CType(oPassword.GetType().GetProperty("btnOK", FLAGS).GetValue(oPassword, Nothing), Button).PerformClick()
+                                End Sub
+        oTimer.Start()
+        Dim oArgs() As Object = {False}
+        Assert.Equal(1, CInt(Run(oForm, "DoPasswordChange", oArgs)))
+        oTimer.Dispose()
+        Assert.Contains("may not change the password", CStr(GetType(LandeVo.frmLandeVo).GetField("m_sLastError", FLAGS).GetValue(oForm)))
+        Dim oStatus() As Form = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Text = "Change Password").ToArray()
+        Assert.Single(oStatus)
+        Assert.False(oStatus(0).Visible)
+        oStatus(0).Close()
         oForm.Dispose()
         Directory.Delete(m_sFolder, True)
     End Sub
