@@ -339,6 +339,12 @@ L0:
 		m_oMV100 = New CrossMatch.Hardware.Handheld.MV100
 		m_oMV100.Parent = Me
 		lResult = (m_oMV100.Initialize() = True)
+		If lResult = 0 Then
+			m_sLastError = "frmImageImport.InitCamera: Error while initializing the camera - please reboot if the problem persists."
+			Exit Function
+		End If
+		' A new camera starts uncancelled; the teardown before a retry had set the flag.
+		m_bCancelled = False
 		m_oMV100.Source = CrossMatch.Hardware.Handheld.CaptureSource.GrayIndex
 		' Binds the SDK's live preview to the label, so the camera draws directly into it.
 		m_oMV100.MugShotLabel(lblImageDisplay)
@@ -381,7 +387,7 @@ L0:
 			btnOK.Enabled = False
 			btnCancel.Enabled = False
 			If m_oMV100.Capture(m_oMV100.Source, CrossMatch.Hardware.Handheld.BitmapMode.MugShot) = False Then
-				MsgBox("Unspecified Device Error - please try again.", MsgBoxStyle.OKOnly, Me.Text)
+				m_sLastError = "Unspecified Device Error - please try again."
 				btnAction.Text = "Live"
 				btnCancel.Enabled = True
 				Exit Function

@@ -314,8 +314,8 @@ Public Class frmPassword
 
             'Verify the username and the old password
             lRet = VerifyUser(bVerified)
-            ' A nonzero result means the service call raised an error, not that the credentials
-            ' were wrong. The attempt counter is left unchanged.
+            ' A nonzero result means the service call failed, not that the credentials were
+            ' wrong. The attempt counter is left unchanged.
             If (lRet <> 0) Then
                 MsgBox(m_sLastError, , Me.Text)
                 Exit Sub
@@ -409,6 +409,10 @@ ErrorHandler:
 
             iRet = .ExecuteProcedure("UserPasswordVerify", False, True, MUGPDACommXML.return_type.MUXML_LONG, pParams)
         End With
+        If iRet <> 0 Then
+            m_sLastError = pComm.LastError()
+            Exit Function
+        End If
 
         ' The user counts as verified only when the procedure's ReturnValue equals "0". Any other
         ' value leaves bVerified False.

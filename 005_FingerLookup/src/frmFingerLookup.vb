@@ -302,7 +302,7 @@ L0:
         Dim bExistsLl As Boolean = False
         Dim iRet As Integer
         ' The server file is copied to a temporary file next to the settings file so clsConfigData
-        ' can load it from disk. It is deleted once all keys have been read.
+        ' can load it from disk. It is deleted as soon as it has been loaded.
         Dim sCfgFileNameLl As String = m_sPath & m_sSettingsFileName & ".temp"
         Dim sKey, sValue As String
         Dim oDevConfig As New MUGPDAClass.clsConfigData
@@ -354,6 +354,7 @@ L0:
             Exit Function
         End If
         iRet = oDevConfig.LoadDataFromFileLl(sCfgFileNameLl)
+        System.IO.File.Delete(sCfgFileNameLl)
         If iRet <> 0 Then
             m_sLastError = "Error reading settings file: " & oDevConfig.GetConfigLastError()
             Exit Function
@@ -398,8 +399,6 @@ L0:
         Else
             m_iFPQualityMinutiaePoints = sValue
         End If
-
-        System.IO.File.Delete(sCfgFileNameLl)
 
         ReadServerSettings = 0
         Exit Function
@@ -1144,6 +1143,7 @@ L0:
 L0:
         m_sLastError = "Error (" & Me.Name & ".WriteFile): " & _
                 Err.Number & " - " & Err.Description
+        If Not oFileStr Is Nothing Then oFileStr.Close()
         WriteFile = 1
     End Function
 

@@ -535,6 +535,10 @@ ErrorHandler:
 
         m_oMV100.Parent = Me
         lRet = m_oMV100.Initialize()
+        If lRet = 0 Then
+            m_sLastError = "frmFingerImport.InitCamera: Error while initializing the camera - please reboot if the problem persists."
+            Return 1
+        End If
         m_oMV100.Source = CrossMatch.Hardware.Handheld.CaptureSource.Finger
         ' Binds the display label as the surface that live and captured images are drawn on.
         m_oMV100.FingerLabel(Me.lblFingerDisplay)
@@ -676,7 +680,7 @@ ErrorHandler:
             ' When the scan cannot start, the Live label and Cancel are restored; OK stays
             ' disabled.
             If Not m_oMV100.Capture(m_oMV100.Source, CrossMatch.Hardware.Handheld.BitmapMode.Scan) Then
-                MsgBox("Unspecified Device Error - please try again.", MsgBoxStyle.OkOnly, Me.Text)
+                m_sLastError = "Unspecified Device Error - please try again."
                 Me.btnAction.Text = "Live"
                 Me.btnCancel.Enabled = True
                 Return 1

@@ -51,7 +51,9 @@ Public Class clsBWConnectivityCheck
         End Get
         Set(ByVal sVal As String)
             m_sAlwaysAvailableUrl = sVal
-            If Not String.IsNullOrEmpty(sVal) Then
+            ' A check already running reads the new URL on its next run.
+            If Not String.IsNullOrEmpty(sVal) AndAlso Not Me.UpdateBackgroundWorker.IsBusy Then
+                Me.UpdateTimer.Enabled = False
                 Me.UpdateBackgroundWorker.RunWorkerAsync()
             End If
         End Set

@@ -110,6 +110,9 @@ Public Class frmLandeVo
 
     ' Submit Vars
     Private m_bSubmitUpdate As Boolean = False
+    ' Held by the submit job while it runs and by each UI action on the records, the last error or
+    ' the displayed key, so that the two never work on them at once.
+    Private m_oSubmitLock As New Object
     Private m_sLastErrorSubmit As String = ""
     Private m_bStatusError As Boolean = False
 
@@ -159,7 +162,7 @@ Public Class frmLandeVo
         If Me.lblStatus.InvokeRequired Then
             Dim oDelegate As New UpdateStatusLabelDelegate(AddressOf UpdateStatusLabel)
             Dim args() As Object = {sText}
-            Me.lblStatus.Invoke(oDelegate, args)
+            Me.lblStatus.BeginInvoke(oDelegate, args)
         Else
             Me.lblStatus.Text = sText
         End If
@@ -179,12 +182,14 @@ Public Class frmLandeVo
         Me.m_oConnectivityCheck.Disabled = True
         If Me.IsDeviceRegistered() And Not m_bUpdater And m_bSettingsRead Then Me.SaveSettings()
 
-        If Not Me.m_oDB Is Nothing Then
-            If Not Me.m_oDB.SaveXMLDB() = 0 Then
-                MsgBox(Me.m_oDB.LastError(), , Me.Text)
+        SyncLock Me.m_oSubmitLock
+            If Not Me.m_oDB Is Nothing Then
+                If Not Me.m_oDB.SaveXMLDB() = 0 Then
+                    MsgBox(Me.m_oDB.LastError(), , Me.Text)
+                End If
+                Me.m_oDB.Uninit()
             End If
-            Me.m_oDB.Uninit()
-        End If
+        End SyncLock
 
         ' DeInit the MUGPDAImportUI Add-In (remove the form)
         Me.DeInitImportUI()
@@ -556,7 +561,9 @@ ErrorHandler:
         End If
 
         ' CLEAN THE IMAGES DIRECTORY
-        iRetFromFunc = Me.CleanImages()
+        SyncLock Me.m_oSubmitLock
+            iRetFromFunc = Me.CleanImages()
+        End SyncLock
         If Not iRetFromFunc = 0 Then
             Return iRetFailed
         End If
@@ -1200,94 +1207,64 @@ ErrorHandler:
             End If
 
             ' Check that each print is not of the same finger
-            If sFinger1 = sFinger2 Then
+            If Not bMatch And sFinger1 = sFinger2 Then
                 MsgBox("The two fingerprints cannot be of the same finger.")
                 Me.EnableButtons()
                 Exit Sub
             End If
         End If
 
-        ' ---------------------------------------------------------------------
-        ' Create the new database transaction
-        sTempCode = "creatdb"
-        ReDim oDataRow(Me.m_oDB.NumFields() - 1)
+        SyncLock Me.m_oSubmitLock
+            ' ---------------------------------------------------------------------
+            ' Create the new database transaction
+            sTempCode = "creatdb"
+            ReDim oDataRow(Me.m_oDB.NumFields() - 1)
 
-        ' Created Date
-        iRetFromFunc = Me.m_oDB.SetFieldValue("DT_Created", _
-                        System.DateTime.Now(), oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Me.EnableButtons()
-            Exit Sub
-        End If
+            ' Created Date
+            iRetFromFunc = Me.m_oDB.SetFieldValue("DT_Created", _
+                            System.DateTime.Now(), oDataRow)
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Me.EnableButtons()
+                Exit Sub
+            End If
 
-        ' Status
-        iRetFromFunc = Me.m_oDB.SetFieldValue("Status", _
-                        "Waiting to send", oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Me.EnableButtons()
-            Exit Sub
-        End If
+            ' Status
+            iRetFromFunc = Me.m_oDB.SetFieldValue("Status", _
+                            "Waiting to send", oDataRow)
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Me.EnableButtons()
+                Exit Sub
+            End If
 
-        ' Message
-        iRetFromFunc = Me.m_oDB.SetFieldValue("Message", _
-                        "Pending", oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Me.EnableButtons()
-            Exit Sub
-        End If
+            ' Message
+            iRetFromFunc = Me.m_oDB.SetFieldValue("Message", _
+                            "Pending", oDataRow)
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Me.EnableButtons()
+                Exit Sub
+            End If
 
-        ' Result
-        iRetFromFunc = Me.m_oDB.SetFieldValue("Result", _
-                        "Pending", oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Me.EnableButtons()
-            Exit Sub
-        End If
+            ' Result
+            iRetFromFunc = Me.m_oDB.SetFieldValue("Result", _
+                            "Pending", oDataRow)
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Me.EnableButtons()
+                Exit Sub
+            End If
 
-        ' Fingerprint
-        Dim iPrintNumber1 As Integer
-        iPrintNumber1 = Me.m_oFLRapidID.GetPrintNumber(sFinger1)
-        iRetFromFunc = Me.m_oDB.SetFieldValue("Print01Finger", _
-                        iPrintNumber1, oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Me.EnableButtons()
-            Exit Sub
-        End If
-
-        ' Store the fingerprint file separately and update the file name variable (like GUID)
-        Dim oGuid As Guid = Guid.NewGuid()
-        sGUID = oGuid.ToString()
-        sPrint01FileName = sGUID & ".fp1.bmp"
-        iRetFromFunc = Me.WriteFile(Me.m_sImagesPath & sPrint01FileName, oFingerImage1)
-        If Not iRetFromFunc = 0 Then
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Me.EnableButtons()
-            Exit Sub
-        End If
-        iRetFromFunc = Me.m_oDB.SetFieldValue("Print01FileName", sPrint01FileName, oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Me.EnableButtons()
-            Exit Sub
-        End If
-
-        If Not bMatch Then
-
-            Dim iPrintNumber2 As Integer
-            iPrintNumber2 = Me.m_oFLRapidID.GetPrintNumber(sFinger2)
-            iRetFromFunc = Me.m_oDB.SetFieldValue("Print02Finger", _
-                        iPrintNumber2, oDataRow)
+            ' Fingerprint
+            Dim iPrintNumber1 As Integer
+            iPrintNumber1 = Me.m_oFLRapidID.GetPrintNumber(sFinger1)
+            iRetFromFunc = Me.m_oDB.SetFieldValue("Print01Finger", _
+                            iPrintNumber1, oDataRow)
             If Not iRetFromFunc = 0 Then
                 Me.m_sLastError = Me.m_oDB.LastError()
                 MsgBox(Me.m_sLastError, , Me.Text)
@@ -1296,56 +1273,88 @@ ErrorHandler:
             End If
 
             ' Store the fingerprint file separately and update the file name variable (like GUID)
-            sPrint02FileName = sGUID & ".fp2.bmp"
-            iRetFromFunc = Me.WriteFile(Me.m_sImagesPath & sPrint02FileName, oFingerImage2)
+            Dim oGuid As Guid = Guid.NewGuid()
+            sGUID = oGuid.ToString()
+            sPrint01FileName = sGUID & ".fp1.bmp"
+            iRetFromFunc = Me.WriteFile(Me.m_sImagesPath & sPrint01FileName, oFingerImage1)
             If Not iRetFromFunc = 0 Then
                 MsgBox(Me.m_sLastError, , Me.Text)
                 Me.EnableButtons()
                 Exit Sub
             End If
-            iRetFromFunc = Me.m_oDB.SetFieldValue("Print02FileName", sPrint02FileName, oDataRow)
+            iRetFromFunc = Me.m_oDB.SetFieldValue("Print01FileName", sPrint01FileName, oDataRow)
             If Not iRetFromFunc = 0 Then
                 Me.m_sLastError = Me.m_oDB.LastError()
                 MsgBox(Me.m_sLastError, , Me.Text)
                 Me.EnableButtons()
                 Exit Sub
             End If
-        End If
 
-        If bMatch Then
-            iRetFromFunc = Me.m_oDB.SetFieldValue(sMatchKey, sMatchValue, oDataRow)
+            If Not bMatch Then
+
+                Dim iPrintNumber2 As Integer
+                iPrintNumber2 = Me.m_oFLRapidID.GetPrintNumber(sFinger2)
+                iRetFromFunc = Me.m_oDB.SetFieldValue("Print02Finger", _
+                            iPrintNumber2, oDataRow)
+                If Not iRetFromFunc = 0 Then
+                    Me.m_sLastError = Me.m_oDB.LastError()
+                    MsgBox(Me.m_sLastError, , Me.Text)
+                    Me.EnableButtons()
+                    Exit Sub
+                End If
+
+                ' Store the fingerprint file separately and update the file name variable (like GUID)
+                sPrint02FileName = sGUID & ".fp2.bmp"
+                iRetFromFunc = Me.WriteFile(Me.m_sImagesPath & sPrint02FileName, oFingerImage2)
+                If Not iRetFromFunc = 0 Then
+                    MsgBox(Me.m_sLastError, , Me.Text)
+                    Me.EnableButtons()
+                    Exit Sub
+                End If
+                iRetFromFunc = Me.m_oDB.SetFieldValue("Print02FileName", sPrint02FileName, oDataRow)
+                If Not iRetFromFunc = 0 Then
+                    Me.m_sLastError = Me.m_oDB.LastError()
+                    MsgBox(Me.m_sLastError, , Me.Text)
+                    Me.EnableButtons()
+                    Exit Sub
+                End If
+            End If
+
+            If bMatch Then
+                iRetFromFunc = Me.m_oDB.SetFieldValue(sMatchKey, sMatchValue, oDataRow)
+                If Not iRetFromFunc = 0 Then
+                    Me.m_sLastError = "Error setting Match demographics (Key: " & sMatchKey & ", Value: " & sMatchValue & "): " & Me.m_oDB.LastError()
+                    MsgBox(Me.m_sLastError, , Me.Text)
+                    Me.EnableButtons()
+                    Exit Sub
+                End If
+            End If
+
+            ' Insert the row into the database
+            sTempCode = "insertdb"
+            iRetFromFunc = Me.m_oDB.InsertRow(oDataRow)
             If Not iRetFromFunc = 0 Then
-                Me.m_sLastError = "Error setting Match demographics (Key: " & sMatchKey & ", Value: " & sMatchValue & "): " & Me.m_oDB.LastError()
+                Me.m_sLastError = Me.m_oDB.LastError()
                 MsgBox(Me.m_sLastError, , Me.Text)
                 Me.EnableButtons()
                 Exit Sub
             End If
-        End If
 
-        ' Insert the row into the database
-        sTempCode = "insertdb"
-        iRetFromFunc = Me.m_oDB.InsertRow(oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
+            ' Save the database to the file system
+            sTempCode = "savedb"
+            iRetFromFunc = Me.m_oDB.SaveXMLDB()
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Me.EnableButtons()
+                Exit Sub
+            End If
+
+            ' Refresh the listview
+            sTempCode = "refreshview"
+            Me.DoRefreshListView()
             Me.EnableButtons()
-            Exit Sub
-        End If
-
-        ' Save the database to the file system
-        sTempCode = "savedb"
-        iRetFromFunc = Me.m_oDB.SaveXMLDB()
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Me.EnableButtons()
-            Exit Sub
-        End If
-
-        ' Refresh the listview
-        sTempCode = "refreshview"
-        Me.DoRefreshListView()
-        Me.EnableButtons()
+        End SyncLock
         Exit Sub
 
 ErrorHandler:
@@ -1510,23 +1519,25 @@ ErrorHandler:
 
         Me.TimerRefreshListView.Enabled = False
 
-        ' Store the currently selected item in the list view (if any)
-        If Me.lvTransactions.SelectedIndices.Count > 0 Then
-            iItemIndex = Me.lvTransactions.SelectedIndices(0)
-        End If
+        SyncLock Me.m_oSubmitLock
+            ' Store the currently selected item in the list view (if any)
+            If Me.lvTransactions.SelectedIndices.Count > 0 Then
+                iItemIndex = Me.lvTransactions.SelectedIndices(0)
+            End If
 
-        ' Fill the list view
-        iRetFromFunc = Me.m_oDB.FillListView(Me.lvTransactions)
-        If Not iRetFromFunc = 0 Then
-            MsgBox(Me.m_oDB.LastError(), , Me.Text)
-            Exit Sub
-        End If
+            ' Fill the list view
+            iRetFromFunc = Me.m_oDB.FillListView(Me.lvTransactions)
+            If Not iRetFromFunc = 0 Then
+                MsgBox(Me.m_oDB.LastError(), , Me.Text)
+                Exit Sub
+            End If
 
-        ' Restore item selection if possible
-        If iItemIndex > -1 Then
-            Me.lvTransactions.Items(iItemIndex).Selected = True
-        End If
-        Me.UpdateSubmitStatus()
+            ' Restore item selection if possible
+            If iItemIndex > -1 Then
+                Me.lvTransactions.Items(iItemIndex).Selected = True
+            End If
+            Me.UpdateSubmitStatus()
+        End SyncLock
         Exit Sub
 
 ErrorHandler:
@@ -1573,6 +1584,7 @@ ErrorHandler:
 ErrorHandler:
         Me.m_sLastError = "Error (" & Me.Name & ".WriteFile): " & _
                                     Err.Number & " - " & Err.Description
+        If Not oFile Is Nothing Then oFile.Close()
         Return iRetError
     End Function ' WriteFile
 
@@ -1670,6 +1682,7 @@ ErrorHandler:
         Dim iRetFromFunc As Integer = 0
         Me.m_sLastErrorSubmit = String.Empty
 
+        SyncLock Me.m_oSubmitLock
         Try
             ' Check for connectivity and for device registration
             If Me.m_oConnectivityCheck.Connectivity And Me.IsDeviceRegistered() Then
@@ -1689,6 +1702,7 @@ ErrorHandler:
         Catch ex As Exception
             e.Result = False
         End Try
+        End SyncLock
     End Sub ' bwSubmit_DoWork
 
     Private Function PollForSends() As Integer
@@ -2341,7 +2355,7 @@ ErrorHandler:
         ' Show the submit error, if any
         If Not CBool(e.Result) Then SetErrorMessage(Me.m_sLastErrorSubmit)
         If Me.m_bSubmitUpdate Then
-            Me.m_oDB.SaveXMLDB()
+            If Not Me.m_oDB.SaveXMLDB() = 0 Then SetErrorMessage(Me.m_oDB.LastError())
             Me.m_oDB.FillListView(Me.lvTransactions)
             Me.m_bSubmitUpdate = False
             Me.UpdateSubmitStatus()
@@ -2449,9 +2463,11 @@ ErrorHandler:
     ' View the selected transaction
     ' ----------------------------------------------------------------------------------
     Private Function DoRecordDisplay(ByVal bRISCSelect As Boolean, ByVal bSORWASelect As Boolean) As Integer
-        Dim iRetFromFunc As Integer = Me.DoRecordDisplayLl(bRISCSelect, bSORWASelect)
-        Me.m_sDisplayedRecordKey = ""
-        Return iRetFromFunc
+        SyncLock Me.m_oSubmitLock
+            Dim iRetFromFunc As Integer = Me.DoRecordDisplayLl(bRISCSelect, bSORWASelect)
+            Me.m_sDisplayedRecordKey = ""
+            Return iRetFromFunc
+        End SyncLock
     End Function ' DoRecordDisplay
 
     Private Function DoRecordDisplayLl(ByVal bRISCSelect As Boolean, ByVal bSORWASelect As Boolean) As Integer
@@ -3861,38 +3877,40 @@ ErrorHandler:
         ' Delete the record
         Select Case MsgBox("Are you sure?", MsgBoxStyle.YesNo, "Delete")
             Case MsgBoxResult.Yes
-                sLoc = "sel1"
-                oLItem = Me.lvTransactions.Items(Me.lvTransactions.SelectedIndices(0))
+                SyncLock Me.m_oSubmitLock
+                    sLoc = "sel1"
+                    oLItem = Me.lvTransactions.Items(Me.lvTransactions.SelectedIndices(0))
 
-                ' Get the row address (index) and delete the row
-                sLoc = "key"
-                sKey = Me.GetListItemKey(oLItem)
-                sLoc = "del1"
-                iRetFromFunc = Me.m_oDB.DeleteRowByKey(CLng(sKey))
-                If Not iRetFromFunc = 0 Then
-                    MsgBox("Error deleting: " & Me.m_oDB.LastError(), , Me.Text)
-                    Exit Sub
-                End If
+                    ' Get the row address (index) and delete the row
+                    sLoc = "key"
+                    sKey = Me.GetListItemKey(oLItem)
+                    sLoc = "del1"
+                    iRetFromFunc = Me.m_oDB.DeleteRowByKey(CLng(sKey))
+                    If Not iRetFromFunc = 0 Then
+                        MsgBox("Error deleting: " & Me.m_oDB.LastError(), , Me.Text)
+                        Exit Sub
+                    End If
 
-                ' Save the database
-                sLoc = "del2"
-                iRetFromFunc = Me.m_oDB.SaveXMLDB()
-                If Not iRetFromFunc = 0 Then
-                    MsgBox("Error deleting*: " & Me.m_oDB.LastError(), , Me.Text)
-                    Exit Sub
-                End If
+                    ' Save the database
+                    sLoc = "del2"
+                    iRetFromFunc = Me.m_oDB.SaveXMLDB()
+                    If Not iRetFromFunc = 0 Then
+                        MsgBox("Error deleting*: " & Me.m_oDB.LastError(), , Me.Text)
+                        Exit Sub
+                    End If
 
-                ' Remove the listview item, select the first valid item in the lv (if any)
-                sLoc = "rem"
-                Me.lvTransactions.Items.Remove(oLItem)
-                If Me.lvTransactions.Items.Count > 0 Then
-                    sLoc = "sel"
-                    Me.lvTransactions.Items(0).Selected = True
-                End If
+                    ' Remove the listview item, select the first valid item in the lv (if any)
+                    sLoc = "rem"
+                    Me.lvTransactions.Items.Remove(oLItem)
+                    If Me.lvTransactions.Items.Count > 0 Then
+                        sLoc = "sel"
+                        Me.lvTransactions.Items(0).Selected = True
+                    End If
 
-                ' Update the submit status
-                sLoc = "upd"
-                Me.UpdateSubmitStatus()
+                    ' Update the submit status
+                    sLoc = "upd"
+                    Me.UpdateSubmitStatus()
+                End SyncLock
         End Select
         Exit Sub
 
@@ -3961,56 +3979,58 @@ ErrorHandler:
         If Not mnuFileResubmit.Enabled Then Exit Sub
         If Me.lvTransactions.SelectedIndices.Count = 0 Then Exit Sub
 
-        ' Get the record associated with the highlighted row
-        sKey = Me.GetSelectedListViewKey()
-        iRetFromFunc = Me.m_oDB.RetrieveRowByKey(CLng(sKey), oDataRow, bFound)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Exit Sub
-        End If
-        If Not bFound Then
-            Me.m_sLastError = "Could not retrieve record by key."
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Exit Sub
-        End If
-        iRetFromFunc = Me.m_oDB.SetFieldValue("Status", "Waiting to send", oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Exit Sub
-        End If
-        iRetFromFunc = Me.m_oDB.SetFieldValue("Message", "Pending", oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Exit Sub
-        End If
-        iRetFromFunc = Me.m_oDB.SetFieldValue("Result", "Pending", oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Exit Sub
-        End If
+        SyncLock Me.m_oSubmitLock
+            ' Get the record associated with the highlighted row
+            sKey = Me.GetSelectedListViewKey()
+            iRetFromFunc = Me.m_oDB.RetrieveRowByKey(CLng(sKey), oDataRow, bFound)
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Exit Sub
+            End If
+            If Not bFound Then
+                Me.m_sLastError = "Could not retrieve record by key."
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Exit Sub
+            End If
+            iRetFromFunc = Me.m_oDB.SetFieldValue("Status", "Waiting to send", oDataRow)
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Exit Sub
+            End If
+            iRetFromFunc = Me.m_oDB.SetFieldValue("Message", "Pending", oDataRow)
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Exit Sub
+            End If
+            iRetFromFunc = Me.m_oDB.SetFieldValue("Result", "Pending", oDataRow)
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Exit Sub
+            End If
 
-        ' Update the row
-        iRetFromFunc = Me.m_oDB.UpdateRow(oDataRow)
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Exit Sub
-        End If
+            ' Update the row
+            iRetFromFunc = Me.m_oDB.UpdateRow(oDataRow)
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Exit Sub
+            End If
 
-        ' Save the database
-        iRetFromFunc = Me.m_oDB.SaveXMLDB()
-        If Not iRetFromFunc = 0 Then
-            Me.m_sLastError = Me.m_oDB.LastError()
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Exit Sub
-        End If
+            ' Save the database
+            iRetFromFunc = Me.m_oDB.SaveXMLDB()
+            If Not iRetFromFunc = 0 Then
+                Me.m_sLastError = Me.m_oDB.LastError()
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Exit Sub
+            End If
 
-        ' Refresh the listview
-        Me.DoRefreshListView()
+            ' Refresh the listview
+            Me.DoRefreshListView()
+        End SyncLock
         Exit Sub
 
 ErrorHandler:
@@ -4025,13 +4045,15 @@ ErrorHandler:
     Private Sub mnuFileReview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileReview.Click
         On Error GoTo ErrorHandler
         Dim iRetFromFunc As Integer
-        iRetFromFunc = Me.DoReviewRecord()
-        If Not iRetFromFunc = 0 Then
+        SyncLock Me.m_oSubmitLock
+            iRetFromFunc = Me.DoReviewRecord()
+            If Not iRetFromFunc = 0 Then
+                Me.m_sDisplayedRecordKey = ""
+                MsgBox(Me.m_sLastError, , Me.Text)
+                Exit Sub
+            End If
             Me.m_sDisplayedRecordKey = ""
-            MsgBox(Me.m_sLastError, , Me.Text)
-            Exit Sub
-        End If
-        Me.m_sDisplayedRecordKey = ""
+        End SyncLock
         Exit Sub
 
 ErrorHandler:

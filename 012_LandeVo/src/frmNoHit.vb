@@ -98,7 +98,7 @@ L0:
             End If
             Me.pbImage.Height = (oBitmap.Height) * dRatio
             Me.pbImage.Width = (oBitmap.Width) * dRatio
-            Me.pbImage.Top = ((Me.lblNoHit.Top - (m_lWorkingTop + 3) - 6 - Me.pbImage.Height) / 2)
+            Me.pbImage.Top = (m_lWorkingTop + 3) + ((Me.lblNoHit.Top - (m_lWorkingTop + 3) - 6 - Me.pbImage.Height) / 2)
             Me.pbImage.Left = (m_lWorkingWidth - Me.pbImage.Width) / 2
             Me.pbImage.SizeMode = PictureBoxSizeMode.StretchImage
             Me.pbImage.Image = oBitmap

@@ -29,6 +29,12 @@ Public Class clsBackgroundWorker
         End Set
     End Property
 
+    Public ReadOnly Property IsBusy() As Boolean
+        Get
+            Return Me.m_oWorker.IsBusy
+        End Get
+    End Property
+
     Public Sub RunWorkerAsync()
         Me.m_oWorker.RunWorkerAsync()
     End Sub

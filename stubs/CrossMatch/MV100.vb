@@ -4,7 +4,8 @@
 ' MV100_IMAGE (any format System.Drawing reads; made grey and fitted to the sensor's frame), else a
 ' generated grey ridge pattern. While the device is initialized and its parent form is shown, the
 ' arrow keys and Enter stand for its Up/Down/Left/Right/Middle buttons (006: Up = Live/Freeze;
-' 001: Left = Live/Freeze).
+' 001: Left = Live/Freeze). MV100_BUSY, a count, makes that many Initialize calls answer False, as a
+' busy or absent camera does (each such call counts it down).
 Imports System.Drawing.Imaging
 Imports System.Runtime.InteropServices
 
@@ -98,6 +99,11 @@ Namespace CrossMatch.Hardware.Handheld
         End Property
 
         Public Function Initialize() As Boolean
+            Dim iBusy As Integer = Val(Environment.GetEnvironmentVariable("MV100_BUSY"))
+            If iBusy > 0 Then
+                Environment.SetEnvironmentVariable("MV100_BUSY", CStr(iBusy - 1))
+                Return False
+            End If
             If Not m_bInitialized Then Application.AddMessageFilter(Me)
             m_bInitialized = True
             Return True

@@ -84,6 +84,7 @@ Public Class CaptureDialogTests
             f.ImageType = clsIFImportUI.MUGPDAImageType.BMP
             f.Compress = True
             Capture(f)
+            Assert.True(CType(Member(f, "cboFinger"), ComboBox).Enabled)
             ClickOK(f)
             Dim sBmp As String = Path.Combine(Folder(f), "RENSAFENFinger.BMP")
             Assert.Null(m_sMessage)
@@ -129,6 +130,29 @@ Public Class CaptureDialogTests
             Assert.Equal(&HD8FF, BitConverter.ToUInt16(File.ReadAllBytes(sJpeg), 0))
             AssertCompressedOf(sJpeg, f.ImageByteArray)
         End Using
+    End Sub
+
+    ' A camera whose first Initialize answers False is started again and captures; one that fails
+    ' twice ends the start with the message, leaving Live off.
+    <Fact> Public Sub CameraInitializationIsRetriedOnceThenReported()
+        Try
+            For Each oNew As Func(Of Form) In New Func(Of Form)() {Function() New DradaRo.frmFingerImport, Function() New MUGPDAImageImportUIMV100.frmImageImport}
+                Environment.SetEnvironmentVariable("MV100_BUSY", "1")
+                Using f As Form = oNew()
+                    Capture(f)
+                End Using
+                Environment.SetEnvironmentVariable("MV100_BUSY", "2")
+                Using f As Form = oNew()
+                    m_sMessage = Nothing
+                    f.Show()
+                    PumpUntil(Function() m_sMessage IsNot Nothing)
+                    Assert.Contains("Camera Initialization failed", m_sMessage)
+                    Assert.False(CType(Member(f, "btnAction"), Button).Enabled)
+                End Using
+            Next
+        Finally
+            Environment.SetEnvironmentVariable("MV100_BUSY", Nothing)
+        End Try
     End Sub
 
     ' A save that the server can't take keeps either dialog open with the error shown.

@@ -88,17 +88,23 @@ Public Class ElviZoTests
         Assert.Contains("officer1,secret1,", ServerFile("users.csv"))
     End Sub
 
+    ' Neither a stopped server nor one that answers the procedure with a failure counts as a wrong
+    ' password.
     <Fact> Public Sub AStoppedServerShowsItsErrorAndCountsNoFailure()
         Dim oForm As frmPassword = NewForm("officer1"), sMessages As New List(Of String)
+        Dim sUsers As String = Path.Combine(m_oServer.DataFolder, "users.csv"), sKept As String = File.ReadAllText(sUsers)
         oForm.CommURL = "http://127.0.0.1:" & ServerFixture.FreePort() & "/MUGRemoteServer/MUGRemoteService.asmx"
         Assert.True(Drive(Of frmPassword)(AddressOf oForm.Display, sMessages,
                           Sub(f) TypeAndOK(f, "secret1", "n1", "n1"), Sub(f) TypeAndOK(f, "secret1", "n1", "n1"),
                           Sub(f) TypeAndOK(f, "secret1", "n1", "n1"), Sub(f) f.CommURL = m_oServer.ServiceUrl,
+                          Sub(f) File.WriteAllText(sUsers, "UserName,Password" & vbLf & "officer1,secret1" & vbLf),
+                          Sub(f) TypeAndOK(f, "secret1", "n1", "n1"), Sub(f) File.WriteAllText(sUsers, sKept),
                           Sub(f) TypeAndOK(f, "wrong", "n1", "n1")))
-        Assert.Equal(4, sMessages.Count)
+        Assert.Equal(5, sMessages.Count)
         Assert.All(sMessages.Take(3), Sub(s) Assert.StartsWith("frmPassword.VerifyUser: ", s))
         Assert.Contains("ConnectFailure", sMessages(0))
-        Assert.Equal("Please verify Username and Old Password", sMessages(3))
+        Assert.StartsWith("clsMUGPDACommXML.ExecuteProcedure: Server Error Msg: ", sMessages(3))
+        Assert.Equal("Please verify Username and Old Password", sMessages(4))
     End Sub
 
     <Fact> Public Sub Display2ReturnsTypedPasswordsOnOKOnly()

@@ -99,6 +99,67 @@ Public Class LandeVoTests
         Directory.Delete(m_sFolder, True)
     End Sub
 
+    ' A control of a form, by its (Friend) name.
+    Private Shared Function Ctl(ByVal oForm As Form, ByVal sName As String) As Control
+        Dim oProperty As PropertyInfo = oForm.GetType().GetProperty(sName, FLAGS)
+        If oProperty IsNot Nothing Then Return CType(oProperty.GetValue(oForm, Nothing), Control)
+        Return CType(oForm.GetType().GetField(sName, FLAGS).GetValue(oForm), Control)
+    End Function
+
+    ' Match mode takes one print (006's dialog, on a device other than an MC75): a print of the
+    ' finger set as the second server finger is stored with the SID typed in frmMatchData.
+    <Fact>
+    Public Sub NewMatchRecordTakesAPrintOfTheSecondServerFinger()
+        Dim oDB As MUGPDAXMLDB.clsMUGPDAXMLDB = Nothing
+        Dim oForm As LandeVo.frmLandeVo = NewForm(oDB)
+        GetType(LandeVo.frmLandeVo).GetField("m_sSettings", FLAGS).SetValue(oForm, "2100111")
+        Dim sMessages As New List(Of String), bBusy As Boolean = False
+        Dim oTimer As New Timer With {.Interval = 50}
+        AddHandler oTimer.Tick, _
+            Sub()
+                If bBusy Then Exit Sub
+                bBusy = True
+                For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToArray()
+                    Dim oText As FieldInfo = f.GetType().GetField("msgbox_text", FLAGS)
+                    If oText IsNot Nothing Then
+                        sMessages.Add(CStr(oText.GetValue(f)))
+                        f.Close()
+                    ElseIf TypeOf f Is LandeVo.frmMatchData Then
+                        Ctl(f, "txtSID").Text = "FL00012345"
+                        CType(Ctl(f, "btnOK"), Button).PerformClick()
+                    ElseIf TypeOf f Is DradaRo.frmFingerImport Then
+                        Dim btnAction As Button = Ctl(f, "btnAction"), btnOK As Button = Ctl(f, "btnOK"), cboFinger As ComboBox = Ctl(f, "cboFinger")
+                        If btnOK.Enabled Then
+                            btnOK.PerformClick()
+                        ElseIf btnAction.Text = "Freeze" Then
+                            btnAction.PerformClick()
+                        ElseIf btnAction.Enabled AndAlso cboFinger.Enabled Then
+                            cboFinger.SelectedItem = cboFinger.Items.Cast(Of MUGPDAClass.clsCode)().First(Function(c) c.Code = "RM")
+                            btnAction.PerformClick()
+                        End If
+                    End If
+                Next
+                bBusy = False
+            End Sub
+        Environment.SetEnvironmentVariable("COREDLL_OEMINFO", "Acme BEU")
+        Try
+            oTimer.Start()
+            Run(oForm, "btnNew_Click", Nothing, EventArgs.Empty)
+        Finally
+            oTimer.Dispose()
+            Environment.SetEnvironmentVariable("COREDLL_OEMINFO", Nothing)
+        End Try
+        Assert.Empty(sMessages)
+        Dim oRow() As Object = Nothing, bFound As Boolean
+        oDB.RetrieveRowByKey(1, oRow, bFound)
+        Assert.True(bFound)
+        Assert.Equal("FL00012345", Value(oDB, "SID", oRow))
+        Assert.Equal(CInt(MUGPDAClass.clsFingers.Fingers.RightMiddle), CInt(Value(oDB, "Print01Finger", oRow)))
+        Assert.True(File.Exists(Path.Combine(m_sFolder, CStr(Value(oDB, "Print01FileName", oRow)))))
+        oForm.Dispose()
+        Directory.Delete(m_sFolder, True)
+    End Sub
+
     <Fact>
     Public Sub ACancelledLogonOnARegisteredDeviceLeavesTheSettingsAsTheyWere()
         Dim sBin As String = Path.GetDirectoryName(GetType(LandeVo.frmLandeVo).Assembly.Location)
