@@ -302,15 +302,13 @@ namespace Jalmedor.SDKInterop
 		public static
 		ReturnValues VerifyTemplate(Template i_Template, EasyBiometryCallback i_Callback, uint i_UserData)
 		{
-			if(i_Callback == null)
+			if(i_Template == null || i_Callback == null)
 				return ReturnValues.BAD_PARAMETERS;
 			
 			CallbackHandler Handler = new CallbackHandler();
 			Handler.m_Callback = i_Callback;
 			ReturnValues Return;
 			
-			// i_Template is not checked for null; a null template raises NullReferenceException
-			// here, after the handler thread has already started.
 			Return = (ReturnValues)EBC_VerifyTemplate(i_Template.m_TemplatePtr, i_UserData);
 		
 			Handler.Terminate();
@@ -884,12 +882,12 @@ namespace Jalmedor.SDKInterop
 				{
 					if(m_Name == null)
 					{
-						// Reads 64 bytes at offset 4 and decodes them as UTF-16, so the name holds
-						// at most 32 characters; Encoding.Unicode keeps the trailing null
+						// Reads the 128 bytes at offset 4 and decodes them as UTF-16, so the name
+						// holds at most 64 characters; Encoding.Unicode keeps the trailing null
 						// characters in the resulting string, and the value is cached after the
 						// first read.
-						byte[] name = new byte[64];
-						for (int i = 0; i < 64; i++)
+						byte[] name = new byte[64*2];
+						for (int i = 0; i < 64*2; i++)
 						{
 							name[i] = Marshal.ReadByte(m_DeviceInfoPtr, (m_NameIndex+i));
 						}
@@ -1103,7 +1101,8 @@ namespace Jalmedor.SDKInterop
 			#region Terminator
 			/// <summary>
 			/// Clears m_Run under the lock and then wakes the waiting thread through the begin
-			/// event so the loop can see the flag and exit, calling FreeCallbacks on the way out.
+			/// event so the loop can see the flag and exit, calling FreeCallbacks on the way out;
+			/// returns only once the thread has ended, so a later handler's events are not freed.
 			/// </summary>
 			public void Terminate()
 			{
@@ -1112,6 +1111,7 @@ namespace Jalmedor.SDKInterop
 					m_Run = false;
 					SignalEvent(m_BeginCallbackEvent);
 				}
+				m_Thread.Join();
 			}
 			#endregion
 			#endregion
