@@ -130,6 +130,7 @@ namespace Symbol.BSCR
         public struct BadPix
         {
             public ushort NumBadPixels;
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = MAX_BAD_PIX)]
             public pixel[] BadPixLst;
         };
 
@@ -172,14 +173,18 @@ namespace Symbol.BSCR
         ///
         /// \brief Reader List Entry
         /// 
+        [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Ansi)]
         public struct ReaderListEntry 
         {                                  
             /// <summary>
             /// This is the reader number that STSelectReader takes.
             /// </summary>
             public int BUSID;                           /// Bus ID --> Reader Number.
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = MAX_DEVICE_STR_LEN)]
             public char[] ManufactureString;            /// String with the manufacturer of the sensor controller
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = MAX_DEVICE_STR_LEN)]
             public char[] DeviceString;                 /// String with the name of the sensor controller
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = MAX_DEVICE_STR_LEN)]
             public char[] FriendlyNameString;           /// String with the name entered into the registry
         }
 
@@ -194,6 +199,7 @@ namespace Symbol.BSCR
             /// Only the first totalReadersFound entries of reader_entry are meaningful.
             /// </summary>
             public int totalReadersFound;               /// Current number of recognized readers found
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = MAX_NUM_READERS)]
             public ReaderListEntry[] reader_entry;                /// READERS details.
         }
 
@@ -204,10 +210,14 @@ namespace Symbol.BSCR
         ///  
         public struct RepairDataStruct
         {
+            // One entry per row or column of the largest sensor window (TCS1A).
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = (int)MAX_WINDOW_SIZE.YMAX.TCS1A)]
             public int[] BadRow;
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = (int)MAX_WINDOW_SIZE.XMAX.TCS1A)]
             public int[] BadCol;
             public BadPix BadPixels;
             public GainOffsetStruct GainOffset;
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = (int)MAX_WINDOW_SIZE.YMAX.TCS1A)]
             public int[] Gradient;                              // EIM Gradient data.  
         };
 
@@ -544,7 +554,7 @@ namespace Symbol.BSCR
         [DllImport("tci.dll",
 			   EntryPoint = "STGetTCIRevision")]
         public static extern FingerPrintReturnCode
-		   STGetTCIRevision(ref char[] i_pTCIRev, ref string i_szDesc, int DescBufSize);
+		   STGetTCIRevision([Out] char[] i_pTCIRev, StringBuilder i_szDesc, int DescBufSize);
 
         
 
@@ -577,7 +587,7 @@ namespace Symbol.BSCR
         [DllImport("tci.dll",
 			   EntryPoint = "STGetEntropy")]
         public static extern FingerPrintReturnCode
-		   STGetEntropy(ref byte[] apEntropy, ref int apnSize);
+		   STGetEntropy(byte[] apEntropy, ref int apnSize);
 
 
         /// <summary>

@@ -1,6 +1,7 @@
 extern alias bscr;
 using System.Collections.Generic;
 using System.Linq;
+using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Xunit;
 using FP = bscr::Symbol.BSCR.FingerPrint;
@@ -47,6 +48,15 @@ public class SymbolTests
 
         manager.CloseFingerprintReader();
         Assert.Equal(FPState.Closed, manager.CurrentFingerprintState);
+    }
+
+    [Fact]
+    public void ReaderListAndRepairDataMarshalAtTheirNativeSizes()
+    {
+        // 4 + 5 readers of (4 + 3 strings of 50 one-byte chars, padded to 156).
+        Assert.Equal(784, Marshal.SizeOf(typeof(FP.ReaderListStruct)));
+        // 360 + 256 ints, 2 + 50 pixels of 4, 4 doubles at 2672, then 360 ints.
+        Assert.Equal(4144, Marshal.SizeOf(typeof(FP.RepairDataStruct)));
     }
 
     [Fact]

@@ -148,7 +148,7 @@ namespace GarleTix
 					--maxIterations;
 					// The counter is checked before the sleep, so a timeout returns without a
 					// final wait.
-					if (1 > maxIterations)
+					if (!COM2exists && 1 > maxIterations)
 					{
 						m_sLastError = "Timeout waiting for peripheral device to power on (" + COM2portName + ").";
 						return 1;

@@ -13,6 +13,8 @@ namespace Symbol.BSCR.Internal
     {
         [DllImport("coredll.dll")]
         private static extern IntPtr CreateDIBSection(IntPtr hdc, [In] ref BITMAPINFO pbmi, uint iUsage, out IntPtr ppvBits, IntPtr hSection, uint dwOffset);
+        [DllImport("coredll.dll")]
+        private static extern bool DeleteObject(IntPtr hObject);
 
         #region Constants
         const int DefaultInitializationTimeout = 3000;
@@ -209,7 +211,10 @@ namespace Symbol.BSCR.Internal
             // updated even when STOpen fails.
             SensorInfo = sensor_dscr;
             if (result != FingerPrint.FingerPrintReturnCode.STERR_OK)
+            {
+                CurrentFingerprintState = FingerPrintState.Authenticated;
                 throw new FingerPrintManagerException("Fingerprint reader could not be opened.", result);
+            }
 
             // Opened is raised as a separate state before the window is configured. Ready comes
             // only after STSetWindow succeeds.
@@ -218,7 +223,12 @@ namespace Symbol.BSCR.Internal
             // Defaults the Window settings to the sensor maximums.
             result = FingerPrint.STSetWindow(defaultXOrigin, defaultYOrigin, SensorInfo.ImageWidth, SensorInfo.ImageHeight, defaultDeltaX, defaultDeltaY);
             if (result != FingerPrint.FingerPrintReturnCode.STERR_OK)
+            {
+                // Undo the open, so the next call opens and sets the window again.
+                FingerPrint.STClose();
+                CurrentFingerprintState = FingerPrintState.Authenticated;
                 throw new FingerPrintManagerException("Fingerprint reader SetWindow() failed.", result);
+            }
 
             //we're ready for a grab fingerprint. TCI Sensor is open and ready for use.
             CurrentFingerprintState = FingerPrintState.Ready;
@@ -273,7 +283,7 @@ namespace Symbol.BSCR.Internal
 
         /// <summary>
         /// Returns null under the same conditions as GrabFingerprintByteArray. A non-null result is
-        /// built from the HBITMAP that CreateFingerBitmap creates.
+        /// built from the HBITMAP that CreateFingerBitmap creates, which is deleted once copied.
         /// </summary>
         public Bitmap GrabFingerprintBitmap()
         {
@@ -282,7 +292,9 @@ namespace Symbol.BSCR.Internal
             if (imageStream != null)
             {
                 IntPtr h = CreateFingerBitmap(SensorInfo.ImageWidth, SensorInfo.ImageHeight, imageStream);
-                return System.Drawing.Image.FromHbitmap(h);
+                Bitmap bitmap = System.Drawing.Image.FromHbitmap(h);
+                DeleteObject(h);
+                return bitmap;
             }
 
             return null;
