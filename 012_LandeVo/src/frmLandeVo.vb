@@ -1683,25 +1683,25 @@ ErrorHandler:
         Me.m_sLastErrorSubmit = String.Empty
 
         SyncLock Me.m_oSubmitLock
-        Try
-            ' Check for connectivity and for device registration
-            If Me.m_oConnectivityCheck.Connectivity And Me.IsDeviceRegistered() Then
+            Try
+                ' Check for connectivity and for device registration
+                If Me.m_oConnectivityCheck.Connectivity And Me.IsDeviceRegistered() Then
 
-                ' Poll for records to send; ... for review updates (otherwise)
-                iRetFromFunc = Me.PollForSends()
-                If Not (iRetFromFunc = 0) Then
-                    Me.m_sLastErrorSubmit = Me.m_sLastError
-                    e.Result = False
+                    ' Poll for records to send; ... for review updates (otherwise)
+                    iRetFromFunc = Me.PollForSends()
+                    If Not (iRetFromFunc = 0) Then
+                        Me.m_sLastErrorSubmit = Me.m_sLastError
+                        e.Result = False
+                        Exit Sub
+                    End If
+                    e.Result = True
                     Exit Sub
                 End If
-                e.Result = True
-                Exit Sub
-            End If
-            e.Result = True ' Handled by Connectivity AND Device Registration
+                e.Result = True ' Handled by Connectivity AND Device Registration
 
-        Catch ex As Exception
-            e.Result = False
-        End Try
+            Catch ex As Exception
+                e.Result = False
+            End Try
         End SyncLock
     End Sub ' bwSubmit_DoWork
 
