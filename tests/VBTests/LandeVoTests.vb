@@ -16,7 +16,7 @@ Public Class LandeVoTests
     ' The form with its record store (012's schema) in a temp folder, as DisplayInit sets it up.
     Private Function NewForm(ByRef oDB As MUGPDAXMLDB.clsMUGPDAXMLDB) As LandeVo.frmLandeVo
         Directory.CreateDirectory(m_sFolder)
-        File.Copy(Path.Combine(ServerFixture.RepoRoot(), "012_LandeVo/src/XMLDBSchema_FLRapidID.xml"), Path.Combine(m_sFolder, "XMLDBSchema_FLRapidID.xml"), True)
+        File.Copy(Path.Combine(ServerFixture.RepoRoot(), "src/LandeVo/XMLDBSchema_FLRapidID.xml"), Path.Combine(m_sFolder, "XMLDBSchema_FLRapidID.xml"), True)
         oDB = New MUGPDAXMLDB.clsMUGPDAXMLDB()
         oDB.Path = m_sFolder & "/"
         oDB.SchemaFileName = "XMLDBSchema_FLRapidID.xml"

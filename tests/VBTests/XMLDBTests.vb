@@ -1,15 +1,15 @@
-' 020 clsMUGPDAXMLDB with the schema that ships with 012 (012_LandeVo/src/XMLDBSchema_FLRapidID.xml).
+' 020 clsMUGPDAXMLDB with the schema that ships with 012 (src/LandeVo/XMLDBSchema_FLRapidID.xml).
 Public Class XMLDBTests
 
     ' A store in a fresh folder holding a copy of 012's schema.
     Private Function NewDB(ByVal lMaxRecords As Long) As MUGPDAXMLDB.clsMUGPDAXMLDB
         Dim sRoot As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(sRoot, "012_LandeVo/src/XMLDBSchema_FLRapidID.xml"))
+        Do Until File.Exists(Path.Combine(sRoot, "src/LandeVo/XMLDBSchema_FLRapidID.xml"))
             sRoot = Path.GetDirectoryName(sRoot.TrimEnd("/"c))
         Loop
         Dim sDir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) & "/"
         Directory.CreateDirectory(sDir)
-        File.Copy(Path.Combine(sRoot, "012_LandeVo/src/XMLDBSchema_FLRapidID.xml"), sDir & "XMLDBSchema_FLRapidID.xml")
+        File.Copy(Path.Combine(sRoot, "src/LandeVo/XMLDBSchema_FLRapidID.xml"), sDir & "XMLDBSchema_FLRapidID.xml")
         Dim oDB As New MUGPDAXMLDB.clsMUGPDAXMLDB()
         oDB.Path = sDir
         oDB.SchemaFileName = "XMLDBSchema_FLRapidID.xml"
