@@ -366,7 +366,7 @@ Public Class frmFingerImport
     Private Function DisplayInit() As Integer
         On Error GoTo ErrorHandler
 
-        Dim lTmpIndexP As Integer
+        Dim iIndex As Integer
         Dim oCode As MUGPDAClass.clsCode
         Dim sFinger As String
         Dim iRet As Integer
@@ -401,10 +401,10 @@ Public Class frmFingerImport
 
         cboFinger.SelectedIndex = -1
 
-        For lTmpIndexP = 0 To cboFinger.Items.Count - 1
-            oCode = cboFinger.Items.Item(lTmpIndexP)
+        For iIndex = 0 To cboFinger.Items.Count - 1
+            oCode = cboFinger.Items.Item(iIndex)
             If oCode.Code = sFinger Then
-                cboFinger.SelectedIndex = lTmpIndexP
+                cboFinger.SelectedIndex = iIndex
                 Exit For
             End If
         Next
