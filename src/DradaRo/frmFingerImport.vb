@@ -70,7 +70,6 @@ Public Class frmFingerImport
     Private m_sLastError As String
     Private m_bOK As Boolean
     Private m_bPrintsSaved As Boolean
-    Private m_eButtonEventArgs As CrossMatch.Hardware.Handheld.ButtonEventArgs
 #End Region
 
 #Region "PROPERTIES"
@@ -529,13 +528,10 @@ ErrorHandler:
     Private Function InitCamera() As Integer
         On Error GoTo ErrorHandler
 
-        Dim lRet As Integer
-
         m_oMV100 = New CrossMatch.Hardware.Handheld.MV100
 
         m_oMV100.Parent = Me
-        lRet = m_oMV100.Initialize()
-        If lRet = 0 Then
+        If Not m_oMV100.Initialize() Then
             m_sLastError = "frmFingerImport.InitCamera: Error while initializing the camera - please reboot if the problem persists."
             Return 1
         End If
@@ -557,8 +553,6 @@ ErrorHandler:
     ''' </summary>
     Private Function DeInitCamera() As Integer
         On Error GoTo ErrorHandler
-
-        Dim iRet As Integer
 
         If m_bCameraInited Then
             If m_oMV100.IsCapturing Then
@@ -748,8 +742,6 @@ ErrorHandler:
     End Sub
 
     Private Sub m_oMV100_OnFingerprintCaptured(ByVal sender As Object, ByVal e As CrossMatch.Hardware.Handheld.ImageEventArgs) Handles m_oMV100.OnFingerprintCaptured
-        Dim iRet As Integer
-
         m_oRENSAFENDisplayStatus.DisplayStatus(Me.Text, "Processing")
         ' Keeps the Processing status visible for 250 ms before it is hidden.
         System.Threading.Thread.Sleep(250)
