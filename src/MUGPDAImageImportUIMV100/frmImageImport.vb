@@ -334,12 +334,10 @@ L0:
 
 	Private Function InitCamera() As Integer
 		On Error GoTo L0
-		Dim lResult As Integer
 		InitCamera = 1
 		m_oMV100 = New CrossMatch.Hardware.Handheld.MV100
 		m_oMV100.Parent = Me
-		lResult = (m_oMV100.Initialize() = True)
-		If lResult = 0 Then
+		If m_oMV100.Initialize() = False Then
 			m_sLastError = "frmImageImport.InitCamera: Error while initializing the camera - please reboot if the problem persists."
 			Exit Function
 		End If
