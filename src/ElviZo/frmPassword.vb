@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 Imports Microsoft.WindowsCE.Forms
-Imports RENSAFENControl
 ''' <summary>
 ''' Holds the connection settings and the user, then hands them to the password forms.
 ''' </summary>
