@@ -248,7 +248,7 @@ Public Class frmPassword
         Dim lTop As Long, lLeft As Long, lWidth As Long, lHeight As Long
 
         pDisplay = New MUGPDADisplayForm.clsMUGPDADisplayForm
-        pDisplay.GetWorkingDimensions(Me, lTop, lLeft, lWidth, lHeight, InputPanel1)
+        pDisplay.GetWorkingDimensions(Me, lTop, lLeft, lHeight, lWidth, InputPanel1)
 
 
         ' Stacks each row 8 pixels below the one above, starting from the working top, and lines
