@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 Imports Microsoft.WindowsCE.Forms
-Imports RENSAFENControl
 ''' <summary>
 ''' Holds the connection settings and the user, then hands them to the password forms.
 ''' </summary>
@@ -249,7 +248,7 @@ Public Class frmPassword
         Dim lTop As Long, lLeft As Long, lWidth As Long, lHeight As Long
 
         pDisplay = New MUGPDADisplayForm.clsMUGPDADisplayForm
-        pDisplay.GetWorkingDimensions(Me, lTop, lLeft, lWidth, lHeight, InputPanel1)
+        pDisplay.GetWorkingDimensions(Me, lTop, lLeft, lHeight, lWidth, InputPanel1)
 
 
         ' Stacks each row 8 pixels below the one above, starting from the working top, and lines
