@@ -269,7 +269,7 @@ Public Class frmImageImport
 
 	Private Function DisplayInit() As Integer
 		Dim lRetVal As Integer
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		' Return-code convention for these helpers: 1 until the last step succeeds, 0 on success.
 		' Error handlers leave 1 and put the text in m_sLastError.
 		DisplayInit = 1
@@ -303,37 +303,37 @@ Public Class frmImageImport
     m_oMUGPDADisplayStatus.HideStatus()
 		DisplayInit = 0
 		Exit Function
-L0:
+ErrorHandler:
     m_oMUGPDADisplayStatus.HideStatus()
 		m_sLastError = "frmImageImport.DisplayInit: " & Err.Number & " - " & Err.Description
 	End Function
 
 	Private Function DisableButtons() As Integer
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		DisableButtons = 1
 		btnAction.Enabled = False
 		btnOK.Enabled = False
 		btnCancel.Enabled = False
 		DisableButtons = 0
 		Exit Function
-L0:
+ErrorHandler:
 		m_sLastError = "frmImageImport.DisableButtons: " & Err.Number & " - " & Err.Description
 	End Function
 
 	Private Function EnableButtons() As Integer
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		EnableButtons = 1
 		btnAction.Text = "Live"
 		btnAction.Enabled = True
 		btnCancel.Enabled = True
 		EnableButtons = 0
 		Exit Function
-L0:
+ErrorHandler:
 		m_sLastError = "frmImageImport.EnableButtons: " & Err.Number & " - " & Err.Description
 	End Function
 
 	Private Function InitCamera() As Integer
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		InitCamera = 1
 		m_oMV100 = New CrossMatch.Hardware.Handheld.MV100
 		m_oMV100.Parent = Me
@@ -349,12 +349,12 @@ L0:
 		m_bCameraInited = True
 		InitCamera = 0
 		Exit Function
-L0:
+ErrorHandler:
 		m_sLastError = "frmImageImport.InitCamera: Error while initializing the camera - please reboot if the problem persists." & vbCrLf & vbCrLf & Err.Number & " - " & Err.Description
 	End Function
 
 	Private Function DeInitCamera() As Integer
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		DeInitCamera = 1
 		m_bCancelled = True
 		' Guarded by m_bCameraInited, so repeated calls are harmless. The OK path relies on this,
@@ -368,12 +368,12 @@ L0:
 		End If
 		DeInitCamera = 0
 		Exit Function
-L0:
+ErrorHandler:
 		m_sLastError = "frmImageImport.DeInitCamera: Error while deinitializing the camera - please reboot if the problem persists." & vbCrLf & vbCrLf & Err.Number & " - " & Err.Description
 	End Function
 	
 	Private Function DoAction() As Integer
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
     DoAction = 1
 		' Toggles between modes. While live, StopDevice freezes the frame, and the image arrives
 		' later through OnMugShotCaptured, which restores the buttons. Otherwise live view starts
@@ -393,14 +393,14 @@ L0:
 		End If
     DoAction = 0
     Exit Function
-L0:
+ErrorHandler:
     m_oMUGPDADisplayStatus.HideStatus()
     m_sLastError = "frmImageImport.btnAction_Click: " & Err.Number & " - " & Err.Description
 	End Function
 
     Private Sub btnAction_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAction.Click
         Dim lRetVal As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         ' Needed because the hardware button calls this handler directly, bypassing the disabled
         ' state of the on-screen button.
         If btnAction.Enabled = False Then
@@ -412,12 +412,12 @@ L0:
             Exit Sub
         End If
         Exit Sub
-L0:
+ErrorHandler:
         MsgBox("frmImageImport.btnAction_Click: " & Err.Number & " - " & Err.Description, vbOKOnly, Me.Text)
     End Sub
 
     Private Sub m_oMV100_OnButtonPressed(ByVal sender As Object, ByVal e As CrossMatch.Hardware.Handheld.ButtonEventArgs) Handles m_oMV100.OnButtonPressed
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Select Case e.Direction
             Case CrossMatch.Hardware.Handheld.ButtonDirection.Left
                 ' The left hardware button acts like Live/Freeze. The middle and right buttons are
@@ -427,12 +427,12 @@ L0:
             Case CrossMatch.Hardware.Handheld.ButtonDirection.Right
         End Select
         Exit Sub
-L0:
+ErrorHandler:
         MsgBox("frmImageImport.m_oMV100_OnButtonPressed: " & Err.Number & " - " & Err.Description, vbOKOnly, Me.Text)
     End Sub
 
 	Private Sub m_oMV100_OnMugShotCaptured(ByVal sender As Object, ByVal e As CrossMatch.Hardware.Handheld.ImageEventArgs) Handles m_oMV100.OnMugShotCaptured
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		If m_bCancelled Then
 			Exit Sub
 		End If
@@ -454,7 +454,7 @@ L0:
     btnOK.Enabled = True
     btnCancel.Enabled = True
     Exit Sub
-L0:
+ErrorHandler:
     MsgBox("frmImageImport.m_oMV100_OnMugShotCaptured: " & Err.Number & " - " & Err.Description, vbOKOnly, Me.Text)
   End Sub
   ''' <summary>
@@ -469,7 +469,7 @@ L0:
   End Sub
 	Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
 		Dim lRetVal As Integer
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		If btnCancel.Enabled = False Then
 			Exit Sub
 		End If
@@ -480,13 +480,13 @@ L0:
 		m_bOK = False
 		Me.Close()
 		Exit Sub
-L0:
+ErrorHandler:
 		MsgBox("frmImageImport.btnCancel_Click: " & Err.Number & " - " & Err.Description, vbOKOnly, Me.Text)
 	End Sub
 
 	Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
 		Dim lRetVal As Integer
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		If btnOK.Enabled = False Then
 			Exit Sub
 		End If
@@ -504,11 +504,11 @@ L0:
 		m_bOK = True
 		Me.Close()
 		Exit Sub
-L0:
+ErrorHandler:
 		MsgBox("frmImageImport.btnOK_Click: " & Err.Number & " - " & Err.Description, vbOKOnly, Me.Text)
 	End Sub
 	Private Function WriteCameraImageToFile() As Integer
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		WriteCameraImageToFile = 1
     ' The bitmap was already saved at capture time, so this only confirms that the file is there.
     If System.IO.File.Exists(m_sFileName & ".BMP") = False Then
@@ -518,7 +518,7 @@ L0:
 		End If
 		WriteCameraImageToFile = 0
 		Exit Function
-L0:
+ErrorHandler:
 		m_sLastError = "frmImageImport.WriteCameraImageToFile: " & Err.Number & " - " & Err.Description
 	End Function
 	Private Function SaveMugshot() As Integer
@@ -527,7 +527,7 @@ L0:
 		Dim oHuffman As New MUGPDAHuffman.clsMUGPDAHuffman
 		Dim oFileStream As System.IO.FileStream
 		Dim oByteArray() As Byte
-		On Error GoTo L0
+		On Error GoTo ErrorHandler
 		SaveMugshot = 1
 		Dim sFriendlyFileExtension As String = oImageConvert.GetImageTypeFileExtension(m_eImageType)
 		' The .bmp is never deleted here, because it is the conversion's input when the target
@@ -625,7 +625,7 @@ L0:
     m_oMUGPDADisplayStatus.HideStatus()
     SaveMugshot = 0
     Exit Function
-L0:
+ErrorHandler:
     m_oMUGPDADisplayStatus.HideStatus()
     ' Closes the stream if the failure happened after it was opened.
     If Not oFileStream Is Nothing Then oFileStream.Close()
