@@ -524,12 +524,12 @@ namespace Jalmedor.SDKInterop
 			{
 				// The bytes are copied as given; the array is expected to already contain a full
 				// header, because Size and DataSize are read from it.
-				IntPtr m_ImagePtr = MemoryManager.AllocHeap(ImageData.Length);
+				IntPtr ImagePtr = MemoryManager.AllocHeap(ImageData.Length);
 				for (int i = 0; i < ImageData.Length; i++)
 				{
-					Marshal.WriteByte(m_ImagePtr, i, ImageData[i]);
+					Marshal.WriteByte(ImagePtr, i, ImageData[i]);
 				}
-				Image o_Image = new Image(m_ImagePtr);
+				Image o_Image = new Image(ImagePtr);
 				o_Image.m_PtrFromArray = true;
 				return o_Image;
 			}
@@ -538,9 +538,9 @@ namespace Jalmedor.SDKInterop
 			{
 				// Copies exactly the Size stored in the header, which for a well-formed image is
 				// 18 + DataSize.
-				int m_ImageSize = (int)Size;
-				byte[] o_Image = new byte[m_ImageSize];
-				for (int i = 0; i < m_ImageSize; i++)
+				int ImageSize = (int)Size;
+				byte[] o_Image = new byte[ImageSize];
+				for (int i = 0; i < ImageSize; i++)
 				{
 					o_Image[i] = Marshal.ReadByte(m_ImagePtr, i);
 				}
@@ -620,11 +620,11 @@ namespace Jalmedor.SDKInterop
 					// the result null.
 					if(m_ImageData == null)
 					{
-						int m_ImageDataSize = (int)DataSize;
-						if(m_ImageDataSize > 0)
+						int ImageDataSize = (int)DataSize;
+						if(ImageDataSize > 0)
 						{
-							m_ImageData = new byte[m_ImageDataSize];
-							for (int i = 0; i < m_ImageDataSize; i++)
+							m_ImageData = new byte[ImageDataSize];
+							for (int i = 0; i < ImageDataSize; i++)
 							{
 								m_ImageData[i] = Marshal.ReadByte(m_ImagePtr, (m_ImageDataIndex+i));
 							}
@@ -700,14 +700,14 @@ namespace Jalmedor.SDKInterop
 
 			#region Public Methods
 			public static
-			Template FromByteArray(byte[] ImageData)
+			Template FromByteArray(byte[] TemplateData)
 			{
-				IntPtr m_TemplatePtr = MemoryManager.AllocHeap(ImageData.Length);
-				for (int i = 0; i < ImageData.Length; i++)
+				IntPtr TemplatePtr = MemoryManager.AllocHeap(TemplateData.Length);
+				for (int i = 0; i < TemplateData.Length; i++)
 				{
-					Marshal.WriteByte(m_TemplatePtr, i, ImageData[i]);
+					Marshal.WriteByte(TemplatePtr, i, TemplateData[i]);
 				}
-				Template o_Template = new Template(m_TemplatePtr);
+				Template o_Template = new Template(TemplatePtr);
 				o_Template.m_PtrFromArray = true;
 				return o_Template;
 			}
@@ -717,12 +717,12 @@ namespace Jalmedor.SDKInterop
 			{
 				// Total size is header plus data, so 500 data bytes give 12 + 500 = 512, written
 				// little-endian as 0x00, 0x02, 0x00, 0x00.
-				uint i_size = (uint)(m_DataIndex + i_Data.Length);
+				uint size = (uint)(m_DataIndex + i_Data.Length);
 				ArrayList ltemplate = new ArrayList();
-				ltemplate.Add((byte)(i_size));
-				ltemplate.Add((byte)(i_size >> 8));
-				ltemplate.Add((byte)(i_size >> 16));
-				ltemplate.Add((byte)(i_size >> 24));
+				ltemplate.Add((byte)(size));
+				ltemplate.Add((byte)(size >> 8));
+				ltemplate.Add((byte)(size >> 16));
+				ltemplate.Add((byte)(size >> 24));
 				// Type, format and ID are each stored as one byte, so only their low 8 bits are
 				// kept.
 				ltemplate.Add((byte)TEMPLATE_VERSION);
@@ -744,9 +744,9 @@ namespace Jalmedor.SDKInterop
 
 			public byte[] ToByteArray()
 			{
-				int m_TemplateSize = (int)Size;
-				byte[] o_Template = new byte[m_TemplateSize];
-				for (int i = 0; i < m_TemplateSize; i++)
+				int TemplateSize = (int)Size;
+				byte[] o_Template = new byte[TemplateSize];
+				for (int i = 0; i < TemplateSize; i++)
 				{
 					o_Template[i] = Marshal.ReadByte(m_TemplatePtr, i);
 				}
@@ -803,11 +803,11 @@ namespace Jalmedor.SDKInterop
 				{
 					if(m_TemplateData == null)
 					{
-						int m_TemplateDataSize = (int)DataSize;
-						if(m_TemplateDataSize > 0)
+						int TemplateDataSize = (int)DataSize;
+						if(TemplateDataSize > 0)
 						{
-							m_TemplateData = new byte[m_TemplateDataSize];
-							for (int i = 0; i < m_TemplateDataSize; i++)
+							m_TemplateData = new byte[TemplateDataSize];
+							for (int i = 0; i < TemplateDataSize; i++)
 							{
 								m_TemplateData[i] = Marshal.ReadByte(m_TemplatePtr, (m_DataIndex+i));
 							}
@@ -1024,9 +1024,9 @@ namespace Jalmedor.SDKInterop
 								// anything else leaves the property null.
 								if(width > 0 && width < 1024 && height > 0 && height < 768)
 								{
-									Stream m_BitmapStream = BitmapStream.Get8BitBitmapStream(width, height, BitmapBitsPtr);
-									m_Bitmap = new Bitmap(m_BitmapStream);
-									m_BitmapStream.Close();
+									Stream bitmapStream = BitmapStream.Get8BitBitmapStream(width, height, BitmapBitsPtr);
+									m_Bitmap = new Bitmap(bitmapStream);
+									bitmapStream.Close();
 								}
 							}
 						}
@@ -1056,9 +1056,9 @@ namespace Jalmedor.SDKInterop
 								{
 									// Same checks as Bitmap, but the stream is produced by the
 									// rotating builder and cached separately.
-									Stream m_BitmapStream = BitmapStream.GetRotated8BitBitmapStream(width, height, BitmapBitsPtr);
-									m_RotatedBitmap = new Bitmap(m_BitmapStream);
-									m_BitmapStream.Close();
+									Stream bitmapStream = BitmapStream.GetRotated8BitBitmapStream(width, height, BitmapBitsPtr);
+									m_RotatedBitmap = new Bitmap(bitmapStream);
+									bitmapStream.Close();
 								}
 							}
 						}
