@@ -933,7 +933,7 @@ namespace Jalmedor.SDKInterop
 			private const int m_UserDataIndex = m_VersionIndex+4;
 			private const int m_TypeIndex = m_UserDataIndex+4;
 			private const int m_IDIndex = m_TypeIndex+4;
-			private const int m_StatusIndex = m_IDIndex+4;
+			internal const int m_StatusIndex = m_IDIndex+4;
 			private const int m_BitmapInfoIndex = m_StatusIndex+4;
 			private const int m_BitmapBitsIndex = m_BitmapInfoIndex+4;
 
@@ -1082,7 +1082,7 @@ namespace Jalmedor.SDKInterop
 
 		internal class CallbackHandler
 		{
-			private const uint m_WaitTimeOut = 0xFFFFFFFF;
+			private const uint m_WaitFailed = 0xFFFFFFFF;
 
 			#region Constructor
 			public CallbackHandler()
@@ -1120,35 +1120,32 @@ namespace Jalmedor.SDKInterop
 			#region Thread Entry
 			private void ThreadProc()
 			{
-				bool i_Run = true;
-				while(i_Run)
+				bool run = true;
+				while(run)
 				{
-					// WaitForEvent returns m_WaitTimeOut (0xFFFFFFFF) on failure; in that case the
+					// WaitForEvent returns m_WaitFailed (0xFFFFFFFF) on failure; in that case the
 					// loop skips dispatch and only rechecks m_Run.
-					if(WaitForEvent(m_BeginCallbackEvent) != m_WaitTimeOut)
+					if(WaitForEvent(m_BeginCallbackEvent) != m_WaitFailed)
 					{
 						lock(this)
 						{
 							if(m_Callback != null && m_Run)
 							{
-								IntPtr ccbInfo = GetCallbackInfo();
-								if(ccbInfo != IntPtr.Zero)
+								IntPtr callbackInfoPtr = GetCallbackInfo();
+								if(callbackInfoPtr != IntPtr.Zero)
 								{
-									// Offset 16 is the same status field that CallbackInfo reads
-									// through m_StatusIndex (0 + 4 × 4); the two must stay in step
-									// if the layout changes.
-									int result = Marshal.ReadInt32(ccbInfo, 16);
+									int status = Marshal.ReadInt32(callbackInfoPtr, CallbackInfo.m_StatusIndex);
 									// Only statuses from CHECK_CANCEL up to
-									// TURN/REMOVE/ANALYSING_FINGER reach the user callback;
+									// ANALYSING_FINGER reach the user callback;
 									// MOVE_UP_RIGHT and higher, including STATUS_DONE, are
 									// answered with 0 without calling it.
-									if(result >= (int)CallbackStatus.CHECK_CANCEL && result < (int)CallbackStatus.MOVE_UP_RIGHT)
+									if(status >= (int)CallbackStatus.CHECK_CANCEL && status < (int)CallbackStatus.MOVE_UP_RIGHT)
 									{
 										// The callback runs on this worker thread while the lock
 										// is held, so a long-running callback delays Terminate,
 										// and its return value is passed back to the native side
 										// as the callback result.
-										int userReturn = m_Callback(new EasyBiometry.CallbackInfo(ccbInfo));
+										int userReturn = m_Callback(new EasyBiometry.CallbackInfo(callbackInfoPtr));
 										SetCallbackReturnValue(userReturn);
 									}
 									else
@@ -1156,7 +1153,7 @@ namespace Jalmedor.SDKInterop
 										SetCallbackReturnValue(0);
 									}
 								}
-							// Signalled only when a callback was delivered under m_Run; after
+							// Signalled on each wake-up that passes the check above; after
 							// Terminate the begin event is signalled but the end event is not.
 							SignalEvent(m_EndCallbackEvent);
 							}
@@ -1164,7 +1161,7 @@ namespace Jalmedor.SDKInterop
 					}
 					lock(this)
 					{
-						i_Run = m_Run;
+						run = m_Run;
 					}
 				}
 			    FreeCallbacks();
