@@ -340,8 +340,7 @@ namespace Jalmedor.SDKInterop
 		{
 			if(i_Template1 == null || i_Template2 == null)
 				return ReturnValues.BAD_PARAMETERS;
-			ReturnValues Return = (ReturnValues)EB_VerifyMatchTemplate(i_Template1.m_TemplatePtr, i_Template2.m_TemplatePtr);
-			return Return;
+			return (ReturnValues)EB_VerifyMatchTemplate(i_Template1.m_TemplatePtr, i_Template2.m_TemplatePtr);
 		}
 
 		public static
