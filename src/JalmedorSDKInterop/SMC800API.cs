@@ -647,7 +647,7 @@ namespace Jalmedor.SDKInterop
 
             // Only a strictly positive flag counts as tampered, so zero and negative values both
             // read as false.
-            _Out.Tampered = Marshal.ReadInt32(i_TamperInfoPtr, _Offset) > 0 ? true : false;
+            _Out.Tampered = Marshal.ReadInt32(i_TamperInfoPtr, _Offset) > 0;
             _Offset += sizeof(Int32);
 
             _Out.Year =
@@ -806,8 +806,7 @@ namespace Jalmedor.SDKInterop
             var _Result = (ReturnValues)SMC_GetPCBInfo(i_PCBNumber, _PCBInfoPtr);
             if (_Result == ReturnValues.SUCCESS)
             {
-                SMC800API.PCBInfo _PCBInfo = MarshalPCBInfoOut(_PCBInfoPtr);
-                o_PCBInfo = _PCBInfo;
+                o_PCBInfo = MarshalPCBInfoOut(_PCBInfoPtr);
             }
             else
             {
@@ -840,8 +839,7 @@ namespace Jalmedor.SDKInterop
             var _Result = (ReturnValues)SMC_GetModuleInfo(i_ModuleNumber, _ModuleInfoPtr);
             if (_Result == ReturnValues.SUCCESS)
             {
-                SMC800API.ModuleInfo _ModuleInfo = MarshalModuleInfoOut(_ModuleInfoPtr);
-                o_ModuleInfo = _ModuleInfo;
+                o_ModuleInfo = MarshalModuleInfoOut(_ModuleInfoPtr);
             }
             else
             {
@@ -862,7 +860,7 @@ namespace Jalmedor.SDKInterop
             var _VerMaj = (UInt32)0;
             var _VerMin = (UInt32)0;
 
-            var _Result = (ReturnValues)SMC_GetSysModuleVersion((Int32)i_Module, ref _VerMaj, ref _VerMin);
+            var _Result = (ReturnValues)SMC_GetSysModuleVersion(i_Module, ref _VerMaj, ref _VerMin);
             o_VerMaj = _VerMaj;
             o_VerMin = _VerMin;
             return _Result;
@@ -879,8 +877,7 @@ namespace Jalmedor.SDKInterop
             var _Result = (ReturnValues)SMC_GetDeviceConfig(_DeviceConfigPtr);
             if (_Result == ReturnValues.SUCCESS)
             {
-                SMC800API.DeviceConfig _DeviceConfig = MarshalDeviceConfigOut(_DeviceConfigPtr);
-                o_DeviceConfig = _DeviceConfig;
+                o_DeviceConfig = MarshalDeviceConfigOut(_DeviceConfigPtr);
             }
             else
             {
@@ -909,8 +906,7 @@ namespace Jalmedor.SDKInterop
         /// </summary>
         public static SMC800API.ReturnValues SetLedState(UInt32 i_Led, SMC800API.LedStates i_StateColor1, SMC800API.LedStates i_StateColor2)
         {
-            var _Result = (ReturnValues)SMC_SetLedState(i_Led, (Int32)i_StateColor1, (Int32)i_StateColor2);
-            return _Result;
+            return (ReturnValues)SMC_SetLedState(i_Led, (Int32)i_StateColor1, (Int32)i_StateColor2);
         }
 
         /// <summary>
@@ -924,8 +920,7 @@ namespace Jalmedor.SDKInterop
             var _Result = (ReturnValues)SMC_GetLastTamper((Int32)i_Whichtamper, _TamperInfoPtr);
             if (_Result == ReturnValues.SUCCESS)
             {
-                SMC800API.TamperInfo _TamperInfo = MarshalTamperInfoOut(_TamperInfoPtr);
-                o_TamperInfo = _TamperInfo;
+                o_TamperInfo = MarshalTamperInfoOut(_TamperInfoPtr);
             }
             else
             {
@@ -939,8 +934,7 @@ namespace Jalmedor.SDKInterop
 
         public static SMC800API.ReturnValues ResetTamper(SMC800API.Tampers i_Whichtamper)
         {
-            var _Result = (ReturnValues)SMC_ResetTamper((Int32)i_Whichtamper);
-            return _Result;
+            return (ReturnValues)SMC_ResetTamper((Int32)i_Whichtamper);
         }
 
         /// <summary>
@@ -965,8 +959,7 @@ namespace Jalmedor.SDKInterop
 
         public static SMC800API.ReturnValues ResetPowerLoss()
         {
-            var _Result = (ReturnValues)SMC_ResetPowerLoss();
-            return _Result;
+            return (ReturnValues)SMC_ResetPowerLoss();
         }
 
         /// <summary>
@@ -991,8 +984,7 @@ namespace Jalmedor.SDKInterop
 
         public static SMC800API.ReturnValues SetRfMode(RfModes i_RfMode)
         {
-            var _Result = (ReturnValues)SMC_SetRfMode((Int32)i_RfMode);
-            return _Result;
+            return (ReturnValues)SMC_SetRfMode((Int32)i_RfMode);
         }
         /// <summary>
         /// On failure the mode falls back to NONE. On success the native integer is cast without
@@ -1021,8 +1013,7 @@ namespace Jalmedor.SDKInterop
         {
             Int32 _On = b_On ? 1 : 0;
 
-            var _Result = (ReturnValues)SMC_SetBacklight(_On);
-            return _Result;
+            return (ReturnValues)SMC_SetBacklight(_On);
         }
 
         /// <summary>
