@@ -240,7 +240,6 @@ namespace Jalmedor.SDKInterop
             {
                 _Buffer[_Index] =
                 Marshal.ReadByte(i_DeviceConfigPtr, _Offset);
-                ;
                 _Offset += sizeof(Byte);
             }
             _Out.SerialNumber = Encoding.ASCII.GetString(_Buffer, 0, _Buffer.Length);
@@ -249,7 +248,6 @@ namespace Jalmedor.SDKInterop
             {
                 _Buffer[_Index] =
                 Marshal.ReadByte(i_DeviceConfigPtr, _Offset);
-                ;
                 _Offset += sizeof(Byte);
             }
             _Out.ManufacturerName = Encoding.ASCII.GetString(_Buffer, 0, _Buffer.Length);
@@ -258,7 +256,6 @@ namespace Jalmedor.SDKInterop
             {
                 _Buffer[_Index] =
                 Marshal.ReadByte(i_DeviceConfigPtr, _Offset);
-                ;
                 _Offset += sizeof(Byte);
             }
             // Only the first 16 bytes are decoded, matching the 16 bytes just read.
@@ -435,32 +432,23 @@ namespace Jalmedor.SDKInterop
             _Offset += sizeof(Byte);
 
             // MemorySize and CpuSpeed are read with ReadInt32, so they use the platform's native
-            // byte order rather than the explicit byte assembly used above. The four single-byte
-            // increments after each read advance past the 4-byte value.
+            // byte order rather than the explicit byte assembly used above.
             _Out.MemorySize = (UInt32)Marshal.ReadInt32(i_DeviceConfigPtr, _Offset);
-            _Offset += sizeof(Byte);
-            _Offset += sizeof(Byte);
-            _Offset += sizeof(Byte);
-            _Offset += sizeof(Byte);
+            _Offset += sizeof(UInt32);
 
             _Out.CpuSpeed = (UInt32)Marshal.ReadInt32(i_DeviceConfigPtr, _Offset);
-            _Offset += sizeof(Byte);
-            _Offset += sizeof(Byte);
-            _Offset += sizeof(Byte);
-            _Offset += sizeof(Byte);
+            _Offset += sizeof(UInt32);
 
             // Flash_Size_Mb is also read in native byte order. That differs from the
             // high-byte-first order used for SDRAM_Size_Mb and NAND_Size_Mb.
             _Out.Flash_Size_Mb =
             (UInt16)Marshal.ReadInt16(i_DeviceConfigPtr, _Offset);
-            _Offset += sizeof(Byte);
-            _Offset += sizeof(Byte);
+            _Offset += sizeof(UInt16);
 
             for (Int32 _Index = 0; _Index < 32; _Index++)
             {
                 _Buffer[_Index] =
                 Marshal.ReadByte(i_DeviceConfigPtr, _Offset);
-                ;
                 _Offset += sizeof(Byte);
             }
 
@@ -470,7 +458,6 @@ namespace Jalmedor.SDKInterop
             {
                 _Buffer[_Index] =
                 Marshal.ReadByte(i_DeviceConfigPtr, _Offset);
-                ;
                 _Offset += sizeof(Byte);
             }
             // As with ModelID, only the 16 bytes just read are decoded.
@@ -480,7 +467,6 @@ namespace Jalmedor.SDKInterop
             {
                 _Buffer[_Index] =
                 Marshal.ReadByte(i_DeviceConfigPtr, _Offset);
-                ;
                 _Offset += sizeof(Byte);
             }
             _Out.OEMMessage0 = Encoding.ASCII.GetString(_Buffer, 0, _Buffer.Length);
@@ -489,7 +475,6 @@ namespace Jalmedor.SDKInterop
             {
                 _Buffer[_Index] =
                 Marshal.ReadByte(i_DeviceConfigPtr, _Offset);
-                ;
                 _Offset += sizeof(Byte);
             }
             _Out.OEMMessage1 = Encoding.ASCII.GetString(_Buffer, 0, _Buffer.Length);
