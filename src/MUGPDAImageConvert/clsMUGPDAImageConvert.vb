@@ -20,7 +20,7 @@ Public Class clsMUGPDAImageConvert
                                                                         ByVal sbJpegFileName As StringBuilder) As Integer
 
     Private Declare Function fnConvertBmpToWsq Lib "ImageConvert.dll" (ByVal sbBmpFileName As StringBuilder, _
-                                                                       ByVal sbJpegFileName As StringBuilder, _
+                                                                       ByVal sbWsqFileName As StringBuilder, _
                                                                        ByVal iWidth As Integer, _
                                                                        ByVal iHeight As Integer, _
                                                                        ByVal iDepth As Integer, _
