@@ -60,8 +60,8 @@ Public Class clsMUGPDAImageConvert
                                  Optional ByRef dBitrate As Double = 0.0) As Integer
 
 
-        ' Exceptions, including a missing DLL or entry point, land at L0 and become return code 1.
-        On Error GoTo L0
+        ' Exceptions, including a missing DLL or entry point, land at ErrorHandler and become return code 1.
+        On Error GoTo ErrorHandler
 
 
         Dim iReturn As Integer = 1          ' error
@@ -108,7 +108,7 @@ Public Class clsMUGPDAImageConvert
 
         Return 0            ' success
 
-L0:
+ErrorHandler:
 
         m_sLastError = "MUGPDAImageConvert.ConvertBMPtoJPEG: " & Err.Number & " - " & Err.Description
         Return iReturn
@@ -118,7 +118,7 @@ L0:
     Public Function ConvertBMPtoJPEG(ByVal sBmpFileName As String, ByVal sJpegFileName As String) As Integer
 
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         Dim sbBmpFileName As New StringBuilder(sBmpFileName)
         Dim sbJpegFileName As New StringBuilder(sJpegFileName)
@@ -136,7 +136,7 @@ L0:
 
         Return 0        ' success
 
-L0:
+ErrorHandler:
 
         m_sLastError = "MUGPDAImageConvert.ConvertBMPtoJPEG: " & Err.Number & " - " & Err.Description & vbCrLf _
                             & Err.LastDllError & vbCrLf _
@@ -150,7 +150,7 @@ L0:
                                     ByVal iPpi As Integer, ByVal dBitrate As Double) As Integer
 
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         Dim sbBmpFileName As New StringBuilder(sBmpFileName)
         Dim sbWsqFileName As New StringBuilder(sWsqFileName)
@@ -168,7 +168,7 @@ L0:
 
         Return 0        ' success
 
-L0:
+ErrorHandler:
 
         m_sLastError = "MUGPDAImageConvert.ConvertBMPtoWSQ: " & Err.Number & " - " & Err.Description
         Return iErrorReturn
