@@ -81,10 +81,10 @@ Public Class clsMUGPDACommXML
                               ByVal sTop_R_ID As String, ByVal sParent_R_ID As String, ByVal sR_ID As String, _
                               ByVal sF_ID As String, ByVal sFI_ID As String, ByVal sExtension As String, _
                               ByVal bCompressed As Boolean, ByVal oImage() As Byte) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Return Request("SaveImage", New Object() {sSite, sSI_ID, sUserName, sTop_D_ID, sParent_D_ID, sD_ID, _
                        sTop_R_ID, sParent_R_ID, sR_ID, sF_ID, sFI_ID, sExtension, bCompressed, oImage})
-L0:
+ErrorHandler:
         m_sLastError = "clsMUGPDACommXML.SaveImage: " & Err.Description
         Return 1
     End Function
@@ -94,10 +94,10 @@ L0:
                                       ByVal sTop_R_ID As String, ByVal sParent_R_ID As String, ByVal sR_ID As String, _
                                       ByVal sF_ID As String, ByVal sFI_ID As String, ByVal sFinger As String, _
                                       ByVal sExtension As String, ByVal oPrint() As Byte) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Return Request("EnrollFingerprint", New Object() {sSite, sSI_ID, sUserName, sTop_D_ID, sParent_D_ID, sD_ID, _
                        sTop_R_ID, sParent_R_ID, sR_ID, sF_ID, sFI_ID, sFinger, sExtension, oPrint})
-L0:
+ErrorHandler:
         m_sLastError = "clsMUGPDACommXML.EnrollFingerprint: " & Err.Description
         Return 1
     End Function
@@ -106,12 +106,12 @@ L0:
     ''' bConnected tells whether the server answered that it can serve; sStatus says so in words.
     ''' </summary>
     Public Function TestConnection(ByRef bConnected As Boolean, ByRef sStatus As String) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         bConnected = False
         bConnected = NewService().TestConnection()
         If bConnected Then sStatus = "Connected to " & CommURL Else sStatus = "The server at " & CommURL & " can not serve"
         Return 0
-L0:
+ErrorHandler:
         m_sLastError = "clsMUGPDACommXML.TestConnection: " & Err.Description
         Return 1
     End Function
