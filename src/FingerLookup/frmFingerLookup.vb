@@ -1198,14 +1198,13 @@ L0:
         On Error GoTo L0
         Dim sFileName As String = m_sPath & m_sFPConfigFileName
         Dim sOut As String = String.Empty
-        Dim bLl As Boolean
         Dim iRet As Integer
         WriteFPConfig = 1
         sOut = "FP Quality Check: " & m_bFPQualityCheck.ToString() & vbCrLf & _
                 "FP Quality Threshold: " & m_iFPQualityThreshold.ToString() & vbCrLf & _
                 "FP Quality Minutiae Points: " & m_iFPQualityMinutiaePoints.ToString() & vbCrLf
-        bLl = (WriteFile(sFileName, sOut) <> 0)
-        If bLl = True Then Exit Function
+        iRet = WriteFile(sFileName, sOut)
+        If iRet <> 0 Then Exit Function
         WriteFPConfig = 0
         Exit Function
 L0:
