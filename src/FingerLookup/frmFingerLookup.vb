@@ -765,7 +765,7 @@ L0:
         On Error GoTo L0
         Dim iRet As Integer
         Dim sFinger1, sFinger2 As String
-        Dim sFinger1Image(), sFinger2Image() As Byte
+        Dim oFingerImage1(), oFingerImage2() As Byte
         Dim iFinger1, iFinger2 As MUGPDAClass.clsFingers.Fingers
         Dim bCaptured As Boolean
         Dim iSearchCount As Integer = 0
@@ -784,8 +784,8 @@ L0:
         btnSearch.Enabled = False
         btnExit.Enabled = False
 
-        iRet = CaptureFP(sFinger1, sFinger1Image, sFinger2, _
-                sFinger2Image, bCaptured)
+        iRet = CaptureFP(sFinger1, oFingerImage1, sFinger2, _
+                oFingerImage2, bCaptured)
         If iRet <> 0 Then
             MsgBox(m_sLastError, , Me.Text)
             btnSearch.Enabled = True
@@ -811,13 +811,13 @@ L0:
             ' With one finger configured, FPSSearch still takes two prints. A one-byte array
             ' holding 255 and the Unknown finger number are sent in place of the second one.
             If m_iNumFingers < 2 Then
-                ReDim sFinger2Image(0)
-                sFinger2Image(0) = 255
+                ReDim oFingerImage2(0)
+                oFingerImage2(0) = 255
                 iFinger2 = clsFingers.Fingers.Unknown
             Else
                 iFinger2 = m_oFingers.GetPrintNumber(sFinger2)
             End If
-            iRet = DoSearch(sFinger1Image, iFinger1, sFinger2Image, _
+            iRet = DoSearch(oFingerImage1, iFinger1, oFingerImage2, _
                     iFinger2, sFields, sValues, iSearchCount, _
                     lFrontImageLength, oFrontImageByteArray)
             If iRet <> 0 Then
