@@ -889,7 +889,7 @@ L0:
             ByRef oFingerImage2() As Byte, _
             ByRef bCaptured As Boolean) As Integer
         On Error GoTo L0
-        Dim oResult As Boolean
+        Dim bResult As Boolean
         Dim oImageType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
         CaptureFPLl = 1
         bCaptured = False
@@ -909,11 +909,11 @@ L0:
             .ReturnImageByteArrayToCaller = True
             .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP
             .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.MUGPDAImportFingerprint
-            oResult = .Display()
+            bResult = .Display()
         End With
         ' Display returning False means the capture was not completed. This returns 0 with
         ' bCaptured False, so the caller re-enables the buttons without showing an error.
-        If oResult = False Then
+        If bResult = False Then
             CaptureFPLl = 0
             Exit Function
         End If
@@ -936,9 +936,9 @@ L0:
                 .ReturnImageByteArrayToCaller = True
                 .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP
                 .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.MUGPDAImportFingerprint
-                oResult = .Display()
+                bResult = .Display()
             End With
-            If oResult = False Then
+            If bResult = False Then
                 CaptureFPLl = 0
                 Exit Function
             End If
