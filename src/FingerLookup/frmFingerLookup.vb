@@ -636,10 +636,10 @@ L0:
         bIsPendingRegLl = False
         bIsRegisteredLl = False
 
-        ' A False result from FPSRegisterDeviceResults is what marks the device as registered
+        ' A 0 (success) result from FPSRegisterDeviceResults is what marks the device as registered
         ' here. The same call fills bIsPendingRegLl.
         If m_oMUGPDACommXML.FPSRegisterDeviceResults(m_sDeviceId, _
-                bIsPendingRegLl) = False Then
+                bIsPendingRegLl) = 0 Then
             bIsRegisteredLl = True
         End If
 
@@ -653,7 +653,7 @@ L0:
                 Exit Function
             End If
             If m_oMUGPDACommXML.FPSRegisterDeviceResults(m_sDeviceId, _
-                    bIsPendingRegLl) = False Then
+                    bIsPendingRegLl) = 0 Then
                 bIsRegisteredLl = True
             End If
         End If
