@@ -800,13 +800,13 @@ L0:
 
         m_oMUGPDADisplayStatus.DisplayStatus(Me.Text, "Searching")
 
-        Dim oRet As System.Windows.Forms.DialogResult = _
-                System.Windows.Forms.DialogResult.Retry
+        Dim oRet As MsgBoxResult = _
+                MsgBoxResult.Retry
         iRet = 1
         ' Repeats the search while it fails and the user picks Retry. The captured images are
         ' reused, not captured again.
         While iRet <> 0 And _
-                oRet = System.Windows.Forms.DialogResult.Retry
+                oRet = MsgBoxResult.Retry
             iFinger1 = m_oFingers.GetPrintNumber(sFinger1)
             ' With one finger configured, FPSSearch still takes two prints. A one-byte array
             ' holding 255 and the Unknown finger number are sent in place of the second one.
@@ -823,7 +823,7 @@ L0:
             If iRet <> 0 Then
                 m_oMUGPDADisplayStatus.HideStatus()
                 oRet = MsgBox(m_sLastError, MsgBoxStyle.RetryCancel, Me.Text)
-                If oRet = System.Windows.Forms.DialogResult.Retry Then
+                If oRet = MsgBoxResult.Retry Then
                     m_oMUGPDADisplayStatus.DisplayStatus(Me.Text, "Searching")
                 End If
             End If
