@@ -100,7 +100,6 @@ L0:
 
     Private Function DisplayInit(ByRef bExitApp As Boolean) As Integer
         On Error GoTo L0
-        Dim sMsg As String = String.Empty
         Dim iRet As Integer
         ' Every result value starts at 1, so an error jump to L0 or an early Exit Function returns
         ' failure. 0 is set only at the end.
@@ -890,7 +889,6 @@ L0:
             ByRef bCaptured As Boolean) As Integer
         On Error GoTo L0
         Dim bResult As Boolean
-        Dim oImageType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
         CaptureFPLl = 1
         bCaptured = False
         If WriteFPConfig() <> 0 Then Exit Function
@@ -918,7 +916,6 @@ L0:
             Exit Function
         End If
         oFingerImage1 = m_oFPImportUI.ImageByteArray
-        oImageType = m_oFPImportUI.ImageType
         sFinger1 = m_oFPImportUI.Finger
         ' The finger actually used is written back to m_sFingers. The next capture then starts on
         ' it, and SaveSettings stores it.
@@ -943,7 +940,6 @@ L0:
                 Exit Function
             End If
             oFingerImage2 = m_oFPImportUI.ImageByteArray
-            oImageType = m_oFPImportUI.ImageType
             sFinger2 = m_oFPImportUI.Finger
             m_sFingers(1) = sFinger2
         ElseIf m_iNumFingers > 2 Then
