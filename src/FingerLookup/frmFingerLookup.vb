@@ -100,7 +100,6 @@ L0:
 
     Private Function DisplayInit(ByRef bExitApp As Boolean) As Integer
         On Error GoTo L0
-        Dim sMsg As String = String.Empty
         Dim iRet As Integer
         ' Every result value starts at 1, so an error jump to L0 or an early Exit Function returns
         ' failure. 0 is set only at the end.
@@ -636,10 +635,10 @@ L0:
         bIsPendingRegLl = False
         bIsRegisteredLl = False
 
-        ' A False result from FPSRegisterDeviceResults is what marks the device as registered
+        ' A 0 (success) result from FPSRegisterDeviceResults is what marks the device as registered
         ' here. The same call fills bIsPendingRegLl.
         If m_oMUGPDACommXML.FPSRegisterDeviceResults(m_sDeviceId, _
-                bIsPendingRegLl) = False Then
+                bIsPendingRegLl) = 0 Then
             bIsRegisteredLl = True
         End If
 
@@ -653,7 +652,7 @@ L0:
                 Exit Function
             End If
             If m_oMUGPDACommXML.FPSRegisterDeviceResults(m_sDeviceId, _
-                    bIsPendingRegLl) = False Then
+                    bIsPendingRegLl) = 0 Then
                 bIsRegisteredLl = True
             End If
         End If
@@ -765,7 +764,7 @@ L0:
         On Error GoTo L0
         Dim iRet As Integer
         Dim sFinger1, sFinger2 As String
-        Dim sFinger1Image(), sFinger2Image() As Byte
+        Dim oFingerImage1(), oFingerImage2() As Byte
         Dim iFinger1, iFinger2 As MUGPDAClass.clsFingers.Fingers
         Dim bCaptured As Boolean
         Dim iSearchCount As Integer = 0
@@ -784,8 +783,8 @@ L0:
         btnSearch.Enabled = False
         btnExit.Enabled = False
 
-        iRet = CaptureFP(sFinger1, sFinger1Image, sFinger2, _
-                sFinger2Image, bCaptured)
+        iRet = CaptureFP(sFinger1, oFingerImage1, sFinger2, _
+                oFingerImage2, bCaptured)
         If iRet <> 0 Then
             MsgBox(m_sLastError, , Me.Text)
             btnSearch.Enabled = True
@@ -800,30 +799,30 @@ L0:
 
         m_oMUGPDADisplayStatus.DisplayStatus(Me.Text, "Searching")
 
-        Dim oRet As System.Windows.Forms.DialogResult = _
-                System.Windows.Forms.DialogResult.Retry
+        Dim oRet As MsgBoxResult = _
+                MsgBoxResult.Retry
         iRet = 1
         ' Repeats the search while it fails and the user picks Retry. The captured images are
         ' reused, not captured again.
         While iRet <> 0 And _
-                oRet = System.Windows.Forms.DialogResult.Retry
+                oRet = MsgBoxResult.Retry
             iFinger1 = m_oFingers.GetPrintNumber(sFinger1)
             ' With one finger configured, FPSSearch still takes two prints. A one-byte array
             ' holding 255 and the Unknown finger number are sent in place of the second one.
             If m_iNumFingers < 2 Then
-                ReDim sFinger2Image(0)
-                sFinger2Image(0) = 255
+                ReDim oFingerImage2(0)
+                oFingerImage2(0) = 255
                 iFinger2 = clsFingers.Fingers.Unknown
             Else
                 iFinger2 = m_oFingers.GetPrintNumber(sFinger2)
             End If
-            iRet = DoSearch(sFinger1Image, iFinger1, sFinger2Image, _
+            iRet = DoSearch(oFingerImage1, iFinger1, oFingerImage2, _
                     iFinger2, sFields, sValues, iSearchCount, _
                     lFrontImageLength, oFrontImageByteArray)
             If iRet <> 0 Then
                 m_oMUGPDADisplayStatus.HideStatus()
                 oRet = MsgBox(m_sLastError, MsgBoxStyle.RetryCancel, Me.Text)
-                If oRet = System.Windows.Forms.DialogResult.Retry Then
+                If oRet = MsgBoxResult.Retry Then
                     m_oMUGPDADisplayStatus.DisplayStatus(Me.Text, "Searching")
                 End If
             End If
@@ -889,8 +888,7 @@ L0:
             ByRef oFingerImage2() As Byte, _
             ByRef bCaptured As Boolean) As Integer
         On Error GoTo L0
-        Dim oResult As Boolean
-        Dim oImageType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
+        Dim bResult As Boolean
         CaptureFPLl = 1
         bCaptured = False
         If WriteFPConfig() <> 0 Then Exit Function
@@ -909,16 +907,15 @@ L0:
             .ReturnImageByteArrayToCaller = True
             .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP
             .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.MUGPDAImportFingerprint
-            oResult = .Display()
+            bResult = .Display()
         End With
         ' Display returning False means the capture was not completed. This returns 0 with
         ' bCaptured False, so the caller re-enables the buttons without showing an error.
-        If oResult = False Then
+        If bResult = False Then
             CaptureFPLl = 0
             Exit Function
         End If
         oFingerImage1 = m_oFPImportUI.ImageByteArray
-        oImageType = m_oFPImportUI.ImageType
         sFinger1 = m_oFPImportUI.Finger
         ' The finger actually used is written back to m_sFingers. The next capture then starts on
         ' it, and SaveSettings stores it.
@@ -936,14 +933,13 @@ L0:
                 .ReturnImageByteArrayToCaller = True
                 .ImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP
                 .DisplayType = MUGPDAImportUI.clsImportUI.MUGPDAImportType.MUGPDAImportFingerprint
-                oResult = .Display()
+                bResult = .Display()
             End With
-            If oResult = False Then
+            If bResult = False Then
                 CaptureFPLl = 0
                 Exit Function
             End If
             oFingerImage2 = m_oFPImportUI.ImageByteArray
-            oImageType = m_oFPImportUI.ImageType
             sFinger2 = m_oFPImportUI.Finger
             m_sFingers(1) = sFinger2
         ElseIf m_iNumFingers > 2 Then
@@ -1198,14 +1194,13 @@ L0:
         On Error GoTo L0
         Dim sFileName As String = m_sPath & m_sFPConfigFileName
         Dim sOut As String = String.Empty
-        Dim bLl As Boolean
         Dim iRet As Integer
         WriteFPConfig = 1
         sOut = "FP Quality Check: " & m_bFPQualityCheck.ToString() & vbCrLf & _
                 "FP Quality Threshold: " & m_iFPQualityThreshold.ToString() & vbCrLf & _
                 "FP Quality Minutiae Points: " & m_iFPQualityMinutiaePoints.ToString() & vbCrLf
-        bLl = (WriteFile(sFileName, sOut) <> 0)
-        If bLl = True Then Exit Function
+        iRet = WriteFile(sFileName, sOut)
+        If iRet <> 0 Then Exit Function
         WriteFPConfig = 0
         Exit Function
 L0:
