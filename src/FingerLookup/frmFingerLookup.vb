@@ -64,7 +64,7 @@ Public Class frmFingerLookup
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) _
             Handles Timer1.Tick
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim iRet As Integer
         Dim bExitApp As Boolean
         ' Disabled first so the tick runs only once.
@@ -92,16 +92,16 @@ Public Class frmFingerLookup
         ' After a successful start, the first capture opens immediately.
         btnSearch_Click(sender, e)
         Exit Sub
-L0:
+ErrorHandler:
         m_oMUGPDADisplayStatus.HideStatus()
         MsgBox("frmFingerLookup.Load: " & Err.Number & " - " & Err.Description, MsgBoxStyle.Exclamation)
         btnExit_Click(New Object, New System.EventArgs)
     End Sub
 
     Private Function DisplayInit(ByRef bExitApp As Boolean) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim iRet As Integer
-        ' Every result value starts at 1, so an error jump to L0 or an early Exit Function returns
+        ' Every result value starts at 1, so an error jump to ErrorHandler or an early Exit Function returns
         ' failure. 0 is set only at the end.
         DisplayInit = 1
         ' Controls are laid out and the form repainted before any prompt or network call.
@@ -178,13 +178,13 @@ L0:
         If iRet <> 0 Then Exit Function
         DisplayInit = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "frmFingerLookup.Initialize: " & Err.Number & " - " & Err.Description
     End Function
 
     Private Function InitializeDefaultSettings() As Integer
         InitializeDefaultSettings = 1
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         m_sCommURL = "/fps/fps.asmx"
         m_sCommURL = InputBox("Enter the Server URL for the BrideLor Device Manager Server:" & vbCrLf & _
                 vbCrLf & _
@@ -215,13 +215,13 @@ L0:
         m_sFingers(0) = "RI"
         InitializeDefaultSettings = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".InitializeDefaultSettings: " & _
                 Err.Number & " - " & Err.Description
     End Function
 
     Private Function ReadSettings() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim sFileName As String = m_sPath & m_sSettingsFileName
         Dim oDevConfig As New MUGPDAClass.clsConfigData
         Dim iRet As Integer
@@ -268,13 +268,13 @@ L0:
         m_iNumFingers = m_sFingers.Length()
         ReadSettings = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.GetType.ToString() & ".ReadSettings): " & _
                 Err.Number & " - " & Err.Description
     End Function
 
     Private Function SaveSettings() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim sFileName As String = m_sPath & m_sSettingsFileName
         Dim sOut As String = String.Empty
         Dim iRet As Integer
@@ -289,13 +289,13 @@ L0:
         If iRet <> 0 Then Exit Function
         SaveSettings = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.GetType.ToString() & ".SaveSettings): " & _
                 Err.Number & " - " & Err.Description
     End Function
 
     Private Function ReadServerSettings() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oMUGPDAWebFIO As MUGPDAWebFIO.clsMUGPDAWebFIO = _
                 New MUGPDAWebFIO.clsMUGPDAWebFIO
         Dim bExistsLl As Boolean = False
@@ -401,7 +401,7 @@ L0:
 
         ReadServerSettings = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.GetType.ToString() & ".ReadServerSettings): " & _
                 Err.Number & " - " & Err.Description
     End Function
@@ -411,7 +411,7 @@ L0:
 
     Private Function CheckForMobileUpdates( _
             ByRef bExitApp As Boolean) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oMU As MUGPDAWebMU.clsMUGPDAWebMU = New MUGPDAWebMU.clsMUGPDAWebMU
         Dim bStartUpdate As Boolean = False
         Dim sNewExecutable As String = ""
@@ -480,13 +480,13 @@ L0:
         End If
         CheckForMobileUpdates = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.GetType.ToString() & ".CheckForUpdates): " & _
                 Err.Number & " - " & Err.Description
     End Function
 
     Private Function DoLogon() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim bNeedsPasswordChange As Boolean = False
         Dim iRet As Integer
         Dim sMsg As String = ""
@@ -546,28 +546,28 @@ L0:
         End If
         DoLogon = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".DoLogon: " & _
                 Err.Number & " - " & Err.Description
     End Function
 
     Private Sub mnuFileChangePassword_Click(ByVal sender As System.Object, _
             ByVal e As System.EventArgs) Handles mnuFileChangePassword.Click
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim iRet As Integer
         iRet = DoPasswordChange()
         If iRet <> 0 Then
             MsgBox(m_sLastError, , Me.Text)
         End If
         Exit Sub
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".ChangePassword_Click): " & _
                 Err.Number & " - " & Err.Description
         MsgBox(m_sLastError, , Me.Text)
     End Sub
 
     Private Function DoPasswordChange() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim iRet As Integer
         Dim sOldPW As String = ""
         Dim sNewPW As String = ""
@@ -592,7 +592,7 @@ L0:
         MsgBox("Password changed successfully.", , Me.Text)
         DoPasswordChange = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".DoPasswordChange): " & _
                 Err.Number & " - " & Err.Description
         DoPasswordChange = 1
@@ -604,7 +604,7 @@ L0:
 
     Private Function DoLogonDisplay() As Integer
         DoLogonDisplay = 1
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oUI As MUGPDALogonUI.clsMUGPDALogonUI = _
                 New MUGPDALogonUI.clsMUGPDALogonUI
         If oUI.Display2(m_sUserName, m_sPassword) <> True Then
@@ -617,7 +617,7 @@ L0:
         End If
         DoLogonDisplay = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".DoLogonDisplay): " & _
                 Err.Number & " - " & Err.Description
     End Function
@@ -625,7 +625,7 @@ L0:
 #End Region
 
     Private Function DoDeviceRegistration() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim iRet As Integer
         Dim bIsPendingRegLl As Boolean = False
         Dim bIsRegisteredLl As Boolean = False
@@ -677,7 +677,7 @@ L0:
         End If
         DoDeviceRegistration = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".DoDeviceRegistration: " & _
                 Err.Number & " - " & Err.Description
     End Function
@@ -734,14 +734,14 @@ L0:
 #Region "Search/Verify Functions"
 
     Private Function InitFPImportUI() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         InitFPImportUI = 0
         If m_bFPImportUIInited = False Then
             m_oFPImportUI = New MUGPDAImportUI.clsImportUI
             m_bFPImportUIInited = True
         End If
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".InitFPImportUI: " & _
                 Err.Number & " - " & Err.Description
         InitFPImportUI = 1
@@ -761,7 +761,7 @@ L0:
 
     Private Sub btnSearch_Click(ByVal sender As System.Object, _
             ByVal e As System.EventArgs) Handles btnSearch.Click
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim iRet As Integer
         Dim sFinger1, sFinger2 As String
         Dim oFingerImage1(), oFingerImage2() As Byte
@@ -851,7 +851,7 @@ L0:
         btnSearch.Enabled = True
         btnExit.Enabled = True
         Exit Sub
-L0:
+ErrorHandler:
         m_oMUGPDADisplayStatus.HideStatus()
         MsgBox("frmFingerLookup.btnSearch: " & Err.Number & " - " & _
                 Err.Description, , Me.Text)
@@ -865,7 +865,7 @@ L0:
             ByRef oFingerImage2() As Byte, _
             ByRef bCaptured As Boolean) As Integer
         CaptureFP = 1
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim bFailed As Boolean
         bFailed = (CaptureFPLl(sFinger1, oFingerImage1, sFinger2, _
                 oFingerImage2, bCaptured) <> 0)
@@ -876,7 +876,7 @@ L0:
         ' returns 0.
         CaptureFP = bFailed
         Exit Function
-L0:
+ErrorHandler:
         DeInitFPImportUI()
         m_sLastError = "Error (" & Me.Name & ".CaptureFP: " & _
         Err.Number & " - " & Err.Description
@@ -887,7 +887,7 @@ L0:
             ByRef sFinger2 As String, _
             ByRef oFingerImage2() As Byte, _
             ByRef bCaptured As Boolean) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim bResult As Boolean
         CaptureFPLl = 1
         bCaptured = False
@@ -950,7 +950,7 @@ L0:
         bCaptured = True
         CaptureFPLl = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".CaptureFPLl: " & _
                 Err.Number & " - " & Err.Description
     End Function
@@ -963,7 +963,7 @@ L0:
             ByRef sValues() As String, ByRef iCount As Integer, _
             ByRef lFrontImageLength As Long, _
             ByRef oFrontImageByteArray() As Byte) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim sSearchId As String = String.Empty
         Dim bIsSearching As Boolean = False
         Dim iRet As Integer
@@ -1008,7 +1008,7 @@ L0:
         End If
         DoSearch = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "frmFingerLookup.DoSearch: " & Err.Number & " - " & _
                 Err.Description
     End Function
@@ -1028,7 +1028,7 @@ L0:
             ByRef sValues() As String, ByRef iCount As Integer, _
             ByVal lFrontImageLength As Long, _
             ByRef oFrontImageByteArray() As Byte) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oCaptureUI As MUGPDACaptureUI.clsMUGPDACaptureUI = _
                 New MUGPDACaptureUI.clsMUGPDACaptureUI
         With oCaptureUI
@@ -1044,7 +1044,7 @@ L0:
             .Display()
         End With
         Exit Function
-L0:
+ErrorHandler:
         MsgBox("frmFingerLookup.DisplayRecord: " & Err.Number & " - " & _
                 Err.Description, , Me.Text)
     End Function
@@ -1114,13 +1114,13 @@ L0:
 
     Private Function WriteFile(ByVal sFileName As String, _
             ByRef sFileContents As String) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oFileContentsLl() As Byte
         ' The text is stored as UTF-8. The byte overload opens the file with FileMode.Create, so
         ' an existing file is replaced.
         oFileContentsLl = System.Text.UTF8Encoding.UTF8.GetBytes(sFileContents)
         Return WriteFile(sFileName, oFileContentsLl)
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".WriteFile): " & _
                 Err.Number & " - " & Err.Description
         Return 1
@@ -1128,7 +1128,7 @@ L0:
 
     Private Function WriteFile(ByVal sFileName As String, _
             ByRef oFileContents() As Byte) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oFileStr As System.IO.FileStream
         oFileStr = New System.IO.FileStream(sFileName, IO.FileMode.Create, IO.FileAccess.Write)
         oFileStr.Write(oFileContents, 0, oFileContents.Length)
@@ -1136,7 +1136,7 @@ L0:
         oFileStr.Close()
         WriteFile = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".WriteFile): " & _
                 Err.Number & " - " & Err.Description
         If Not oFileStr Is Nothing Then oFileStr.Close()
@@ -1191,7 +1191,7 @@ L0:
     End Sub
 
     Private Function WriteFPConfig() As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim sFileName As String = m_sPath & m_sFPConfigFileName
         Dim sOut As String = String.Empty
         Dim iRet As Integer
@@ -1203,7 +1203,7 @@ L0:
         If iRet <> 0 Then Exit Function
         WriteFPConfig = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.Name & ".WriteFPConfig: " & _
                 Err.Number & " - " & Err.Description
         WriteFPConfig = 1
