@@ -1,9 +1,9 @@
-' The capture add-in interface: an image capture dialog (such as 011's clsGarleTix) takes the
+' The capture add-in interface: an image capture dialog (such as GarleTix's clsGarleTix) takes the
 ' caller's settings, shows itself with Display and hands back the image, its type and the finger.
 Public Interface clsIFImportUI
 
-    ' The image types a capture can return. BMP and JPEG are what 003 converts between; WSQ is the
-    ' fingerprint format 012 asks for.
+    ' The image types a capture can return. BMP and JPEG are what MUGPDAImageConvert converts
+    ' between; WSQ is the fingerprint format LandeVo asks for.
     Enum MUGPDAImageType
         BMP
         JPEG

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The capture add-in that the programs call. Display picks the capture for the hardware: the
-''' Symbol MC75 uses 011's clsGarleTix (through clsIFImportUI), any other device 006's
+''' Symbol MC75 uses GarleTix's clsGarleTix (through clsIFImportUI), any other device DradaRo's
 ''' frmFingerImport (the MV100). The caller's settings are copied in before each capture, and the
 ''' image, its type and the finger are copied back after it.
 ''' </summary>
