@@ -313,7 +313,7 @@ ErrorHandler:
         Dim oColumns As New List(Of Integer)
         Dim oRow() As Object
         Dim oItem As ListViewItem
-        Dim lColor As Long = -1
+        Dim lColorIndex As Long = -1
         Dim i As Integer
 
         If Me.m_oFields.Length > 1 Then oColumns.Add(1)
@@ -321,7 +321,7 @@ ErrorHandler:
         For i = 2 To Me.m_oFields.Length - 1
             If Not Me.m_oFields(i).bBinary Then oColumns.Add(i)
         Next
-        Me.GetFieldIndex("LVColor", lColor)
+        Me.GetFieldIndex("LVColor", lColorIndex)
 
         lvList.BeginUpdate()
         lvList.Items.Clear()
@@ -334,8 +334,8 @@ ErrorHandler:
             For i = 1 To oColumns.Count - 1
                 oItem.SubItems.Add(CStr(oRow(oColumns(i))))
             Next
-            If lColor >= 0 AndAlso CStr(oRow(lColor)) <> "" Then
-                oItem.BackColor = Color.FromName(StrConv(CStr(oRow(lColor)), VbStrConv.ProperCase))
+            If lColorIndex >= 0 AndAlso CStr(oRow(lColorIndex)) <> "" Then
+                oItem.BackColor = Color.FromName(StrConv(CStr(oRow(lColorIndex)), VbStrConv.ProperCase))
             End If
             lvList.Items.Add(oItem)
         Next
@@ -413,9 +413,9 @@ ErrorHandler:
     End Function
 
     ' The image the bytes hold, or Nothing where System.Drawing can not read them (a WSQ print)
-    Private Function ToImage(ByVal bData() As Byte) As Image
+    Private Function ToImage(ByVal oData() As Byte) As Image
         Try
-            Return Image.FromStream(New MemoryStream(bData))
+            Return Image.FromStream(New MemoryStream(oData))
         Catch
             Return Nothing
         End Try
