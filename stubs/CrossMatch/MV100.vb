@@ -1,11 +1,12 @@
 ' Stand-in for the CrossMatch.Hardware.Handheld assembly: the MV100 handheld's camera and
-' fingerprint device, with only the members that the capture dialogs 001 (mugshot) and 006
-' (fingerprint) use. The frame is read from the image file named by the environment variable
-' MV100_IMAGE (any format System.Drawing reads; made grey and fitted to the sensor's frame), else a
-' generated grey ridge pattern. While the device is initialized and its parent form is shown, the
-' arrow keys and Enter stand for its Up/Down/Left/Right/Middle buttons (006: Up = Live/Freeze;
-' 001: Left = Live/Freeze). MV100_BUSY, a count, makes that many Initialize calls answer False, as a
-' busy or absent camera does (each such call counts it down).
+' fingerprint device, with only the members that the capture dialogs MUGPDAImageImportUIMV100
+' (mugshot) and DradaRo (fingerprint) use. The frame is read from the image file named by the
+' environment variable MV100_IMAGE (any format System.Drawing reads; made grey and fitted to the
+' sensor's frame), else a generated grey ridge pattern. While the device is initialized and its
+' parent form is shown, the arrow keys and Enter stand for its Up/Down/Left/Right/Middle buttons
+' (DradaRo: Up = Live/Freeze; MUGPDAImageImportUIMV100: Left = Live/Freeze). MV100_BUSY, a count,
+' makes that many Initialize calls answer False, as a busy or absent camera does (each such call
+' counts it down).
 Imports System.Drawing.Imaging
 Imports System.Runtime.InteropServices
 

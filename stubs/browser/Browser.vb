@@ -1,4 +1,4 @@
-' Stand-in for the handheld's web browser (IExplore.exe), which 012 LandeVo starts with a URL
+' Stand-in for the handheld's web browser (IExplore.exe), which LandeVo starts with a URL
 ' (SORWA: the sex offender registry page of a record). Usage: mono IExplore.exe <url>
 ' It fetches the page and shows its address, HTTP status and text (tags removed, one line per
 ' row or paragraph); a new address can be typed and followed with Go.

@@ -1,5 +1,5 @@
 ' Stand-in for the FIO file service (/fio/fio.asmx; /MUGRemoteServer/FIO/FIO.asmx) that
-' clsMUGPDAWebFIO (022) calls: it serves the files of the folder fio in the data folder (the server
+' clsMUGPDAWebFIO calls: it serves the files of the folder fio in the data folder (the server
 ' settings files FingerLookup and LandeVo read). bMapPath True names a file of that folder, False a
 ' full path on this machine.
 Imports System.Web.Services

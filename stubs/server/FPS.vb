@@ -1,7 +1,7 @@
-' Stand-in for the FPS web service (/fps/fps.asmx) that 008's FPS.FPSWebService proxy calls for
-' 005 FingerLookup: user logon and password change, device registration, and fingerprint search.
-' Its replies are the types of 008's FPS/FPSWebService.asmx.vb (compiled in here too). Data, in the
-' data folder's fps/ subfolder:
+' Stand-in for the FPS web service (/fps/fps.asmx) that MUGPDACommXML's FPS.FPSWebService proxy
+' calls for FingerLookup: user logon and password change, device registration, and fingerprint
+' search. Its replies are the types of MUGPDACommXML's FPS/FPSWebService.asmx.vb (compiled in here
+' too). Data, in the data folder's fps/ subfolder:
 '   users.csv    UserName,Password,WarningMsg (a warning sent at logon, e.g. that the password
 '                expires soon; a password change clears it)
 '   devices.csv  DeviceId,MachineName,DeviceType,DeviceModel,UserName,Registered,Pending (a new

@@ -1,6 +1,6 @@
-' Stand-in for the server-side handler of 008's clsMUGPDACommXML calls, reached through
+' Stand-in for the server-side handler of clsMUGPDACommXML's calls, reached through
 ' MUGRemoteService.HandleRequest. The stored procedures of the real database are done here on the
-' data folder's files: users.csv (LocationCode,UserName,Password; an empty LocationCode fits every
+' data folder's files: users.csv (UserName,Password,LocationCode; an empty LocationCode fits every
 ' location), actionlog.csv, images.csv + images/, prints.csv + prints/.
 Namespace MUGRemoteServerHandlerCommXML
     Public Class clsMUGRemoteServerHandlerCommXML

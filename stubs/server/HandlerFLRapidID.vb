@@ -1,4 +1,4 @@
-' Stand-in for the server-side Rapid ID handler that 012 LandeVo reaches through
+' Stand-in for the server-side Rapid ID handler that LandeVo reaches through
 ' MUGRemoteService.HandleRequest ("MUGRemoteServerHandlerFLRapidID.clsMUGRemoteServerHandlerFLRapidID"),
 ' with the state's identification system behind it. Data, in the data folder's rapidid/ subfolder:
 '   users.csv        UserName,Password,U_ID,AllowPasswordChange,Expired,ExpiresInDays,Settings,RFPCode,
@@ -36,7 +36,7 @@ Namespace MUGRemoteServerHandlerFLRapidID
             Return 0
         End Function
 
-        ' oArgs: 0 user, 1 U_ID, 2 old password (as 002's password form returns it), 3 new password.
+        ' oArgs: 0 user, 1 U_ID, 2 old password (as ElviZo's password form returns it), 3 new password.
         Public Function ChangePassword(ByRef oArgs() As Object, ByRef sLastError As String) As Integer
             Dim oUsers As List(Of Dictionary(Of String, String)) = ServerData.ReadTable(USERS)
             Dim oUser As Dictionary(Of String, String) = FindRow(oUsers, "U_ID", CStr(oArgs(1)))

@@ -1,5 +1,5 @@
 ' Stand-in for the MU update service (/mu/mu.asmx; /MUGRemoteServer/MU/MU.asmx) that
-' clsMUGPDAWebMU (023) calls: the update files of an application are the files of the folder
+' clsMUGPDAWebMU calls: the update files of an application are the files of the folder
 ' mu/<appName> in the data folder. Each check is logged in mu/checks.csv (DeviceId, AppName, Time).
 Imports System.Web.Services
 

@@ -1,7 +1,8 @@
 ' Stand-in for the MUGRemoteService web service (/MUGRemoteServer/MUGRemoteService.asmx) whose
-' client proxy ships in 008 and 012. HandleRequest runs method sMethod of the handler class named
-' by sAssembly (a class of this server, e.g. MUGRemoteServerHandlerCommXML.clsMUGRemoteServerHandlerCommXML),
-' which has the shape: Public Function <sMethod>(ByRef oArgs() As Object, ByRef sLastError As String) As Integer
+' client proxy ships in MUGPDACommXML and LandeVo. HandleRequest runs method sMethod of the
+' handler class named by sAssembly (a class of this server, e.g.
+' MUGRemoteServerHandlerCommXML.clsMUGRemoteServerHandlerCommXML), which has the shape:
+' Public Function <sMethod>(ByRef oArgs() As Object, ByRef sLastError As String) As Integer
 Imports System.Reflection
 Imports System.Web.Services
 

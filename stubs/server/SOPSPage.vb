@@ -1,4 +1,4 @@
-' Stand-in for the state's sex offender registry web page that 012 LandeVo's SORWA button opens
+' Stand-in for the state's sex offender registry web page that LandeVo's SORWA button opens
 ' (SOPSURL.info's "SOPS URL" with the record's SID appended), served at /SOPS/Offender.ashx?SID=<SID>.
 ' It lists the fields of the enrolled records (data folder's rapidid/records/*/fields.csv) whose SID
 ' is the one asked for.

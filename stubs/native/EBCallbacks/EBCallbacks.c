@@ -1,16 +1,16 @@
 /*
  * Stand-in for EBCallbacks.dll (also loaded as EbCallbacks.dll), the Jalmedor handheld's bridge
- * between the EasyBiometry capture calls and 009's managed callback thread
+ * between the EasyBiometry capture calls and Jalmedor.SDKInterop's managed callback thread
  * (EasyBiometry.CallbackHandler). EBC_* run the EasyBiometry stand-in's capture; at each progress
  * status the bridge publishes the callback block (GetCallbackInfo), signals the begin event and
  * waits until the callback thread has answered (SetCallbackReturnValue) and signalled the end
  * event; the answer goes back to the capture (non-zero cancels).
- * The events are Windows CE style handles for SignalEvent/WaitForEvent. 009 signals the begin event
- * itself only to stop a handler thread (CallbackHandler.Terminate), and every handler shares the
- * same handles, so such a stop wakes every handler thread created before it (each thread's own stop
- * is then never taken by another thread), while a published status wakes one thread. A block is
- * answered once; a wake-up that finds none only signals a spare end event, which the bridge passes
- * over until its answer has come.
+ * The events are Windows CE style handles for SignalEvent/WaitForEvent. Jalmedor.SDKInterop
+ * signals the begin event itself only to stop a handler thread (CallbackHandler.Terminate), and
+ * every handler shares the same handles, so such a stop wakes every handler thread created before
+ * it (each thread's own stop is then never taken by another thread), while a published status
+ * wakes one thread. A block is answered once; a wake-up that finds none only signals a spare end
+ * event, which the bridge passes over until its answer has come.
  */
 #include <pthread.h>
 #include <stdint.h>

@@ -1,5 +1,5 @@
 /*
- * Stand-in for EasyBiometry.dll, the biometry SDK of the Jalmedor handheld, called by 009's
+ * Stand-in for EasyBiometry.dll, the biometry SDK of the Jalmedor handheld, called by
  * Jalmedor.SDKInterop.EasyBiometry. One fingerprint device (number 0). A capture is a grey
  * 256x360 frame at 500 dpi: the file named by the environment variable EB_SENSOR_IMAGE (8/24-bit
  * BMP, binary PGM or a saved Jalmedor image) when set, else a ridge pattern generated from the

@@ -1,8 +1,8 @@
 /*
  * Stand-in for the EasyBiometry SDK header: the capture calls with a progress callback that the
- * EBCallbacks stand-in bridges to 009's callback thread. The callback gets the 28-byte callback
- * block (version, user data, type, finger ID, status, bitmap header, bitmap bits: seven 32-bit
- * values) and answers 0 to go on, anything else to cancel.
+ * EBCallbacks stand-in bridges to Jalmedor.SDKInterop's callback thread. The callback gets the
+ * 28-byte callback block (version, user data, type, finger ID, status, bitmap header, bitmap bits:
+ * seven 32-bit values) and answers 0 to go on, anything else to cancel.
  */
 #include <stdint.h>
 

@@ -1,5 +1,5 @@
 /*
- * Stand-in for the native ImageConvert.dll that 003 MUGPDAImageConvert declares
+ * Stand-in for the native ImageConvert.dll that MUGPDAImageConvert declares
  * (fnConvertBmpToJpeg, fnConvertBmpToWsq); Mono loads it as libImageConvert.so.
  *
  * fnConvertBmpToJpeg converts for real with Debian's libjpeg (libjpeg-dev).

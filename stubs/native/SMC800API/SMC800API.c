@@ -1,5 +1,5 @@
 /*
- * Stand-in for SMC800API.dll, the hardware layer (HAL) of the Jalmedor handheld, called by 010's
+ * Stand-in for SMC800API.dll, the hardware layer (HAL) of the Jalmedor handheld, called by
  * Jalmedor.SDKInterop.SMC800API. The answers come from this machine and from settings
  * (environment variables):
  *   SMC800_MANUFACTURER (default "Jalmedor"), SMC800_MODEL (default "SMC800"): the device's names;
@@ -9,8 +9,8 @@
  *     (default /sys/class/thermal/thermal_zone0/temp); unreadable gives INTERNAL_ERROR.
  * Serial number from /etc/machine-id; memory, CPU speed, flash, MAC and IP address of this machine;
  * boards: MAIN, KEYBOARD, LCD. LEDs, RF mode, backlight, tamper and power-loss flags are kept in
- * memory. Blocks are written in the layouts 010 reads (device configuration 237 bytes, module 49,
- * board 22, tamper 7 x 32 bits).
+ * memory. Blocks are written in the layouts the wrapper reads (device configuration 237 bytes,
+ * module 49, board 22, tamper 7 x 32 bits).
  */
 #include <arpa/inet.h>
 #include <ifaddrs.h>

@@ -1,6 +1,6 @@
 /*
  * Stand-in for tci.dll, the fingerprint sensor (TouchChip) library of the Symbol BSCR sled,
- * called by 013's FingerPrint/FingerPrintManager. Only the calls that are reached here:
+ * called by Symbol.BSCR's FingerPrint/FingerPrintManager. Only the calls that are reached here:
  * STInitialize, STAuthentify, STClose, STTerminate. STAuthentify unlocks the vendor's licensed
  * chip software; the licence check stays in force, so this stand-in always refuses it and the
  * reader never gets past Initialized. Return codes are FingerPrint.FingerPrintReturnCode values.
