@@ -9,7 +9,7 @@ using Jalmedor.SDKInterop;
 using Xunit;
 using EB = Jalmedor.SDKInterop.EasyBiometry;
 
-// 009/010 Jalmedor.SDKInterop over the EasyBiometry, EBCallbacks and SMC800API stand-ins.
+// Jalmedor.SDKInterop over the EasyBiometry, EBCallbacks and SMC800API stand-ins.
 public class JalmedorTests
 {
 	[Fact]

@@ -8,7 +8,8 @@ using FP = bscr::Symbol.BSCR.FingerPrint;
 using RC = bscr::Symbol.BSCR.FingerPrint.FingerPrintReturnCode;
 using FPState = bscr::Symbol.BSCR.FingerPrintState;
 
-// 013 Symbol.BSCR (on the tci stand-in), 011's MDP framing and sled power, 004's finger chooser.
+// Symbol.BSCR (on the tci stand-in), GarleTix's MDP framing and sled power, MUGPDAFingerSelect's
+// finger chooser.
 public class SymbolTests
 {
     [Fact]

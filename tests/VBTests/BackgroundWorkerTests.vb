@@ -1,4 +1,4 @@
-' 021 clsBackgroundWorker: DoWork off the UI thread, RunWorkerCompleted back on it.
+' clsBackgroundWorker: DoWork off the UI thread, RunWorkerCompleted back on it.
 Public Class BackgroundWorkerTests
 
     <Fact> Public Sub ResultAndErrorReachCompletedOnTheUIThread()

@@ -1,8 +1,8 @@
 Imports System.Reflection
 Imports MUGPDAIFImportUI
 
-' The MV100 capture dialogs (006 frmFingerImport, 001 frmImageImport) driven through their own
-' buttons, with the CrossMatch stand-in's generated frame.
+' The MV100 capture dialogs (DradaRo's frmFingerImport, MUGPDAImageImportUIMV100's frmImageImport)
+' driven through their own buttons, with the CrossMatch stand-in's generated frame.
 Public Class CaptureDialogTests
     Implements IClassFixture(Of ServerFixture), IDisposable
 

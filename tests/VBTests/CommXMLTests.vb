@@ -14,7 +14,7 @@ Public Class CommXMLTests
         NewComm.CommURL = sUrl
     End Function
 
-    ' Runs a password procedure the way 002's frmPassword does; gives the call's result and ReturnValue.
+    ' Runs a password procedure the way frmPassword does; gives the call's result and ReturnValue.
     Private Function RunPassword(ByVal oComm As clsMUGPDACommXML, ByVal sProc As String, ByVal sSite As String, ByVal sUser As String, ByVal sPassword As String) As String
         Dim oParams As New Collection
         oParams.Add(New clsCommDBParam("LocationCode", 1, False, sSite, Nothing, False))

@@ -1,4 +1,4 @@
-' 019 clsMUGPDAHuffman.EncodeFile.
+' clsMUGPDAHuffman.EncodeFile.
 Public Class HuffmanTests
 
     ' Decodes EncodeFile's output: length, 256 code lengths, canonical codes (first bit high).

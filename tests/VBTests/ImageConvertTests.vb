@@ -1,6 +1,6 @@
 Imports MUGPDAIFImportUI
 
-' 003 clsMUGPDAImageConvert.ConvertImage through the native ImageConvert stand-in.
+' clsMUGPDAImageConvert.ConvertImage through the native ImageConvert stand-in.
 Public Class ImageConvertTests
 
     ' A 40x30 BMP at <base>.bmp (ConvertImage asks for ".BMP": one file on the device); returns <base>.

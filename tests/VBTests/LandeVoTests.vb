@@ -1,4 +1,4 @@
-' Tests of 012 LandeVo's main form: its background submit job against the stand-in server, and its
+' Tests of LandeVo's main form: its background submit job against the stand-in server, and its
 ' rules for the first review description and for "no hit" responses.
 Imports System.Reflection
 
@@ -13,7 +13,7 @@ Public Class LandeVoTests
         m_oServer = oServer
     End Sub
 
-    ' The form with its record store (012's schema) in a temp folder, as DisplayInit sets it up.
+    ' The form with its record store (LandeVo's schema) in a temp folder, as DisplayInit sets it up.
     Private Function NewForm(ByRef oDB As MUGPDAXMLDB.clsMUGPDAXMLDB) As LandeVo.frmLandeVo
         Directory.CreateDirectory(m_sFolder)
         File.Copy(Path.Combine(ServerFixture.RepoRoot(), "src/LandeVo/XMLDBSchema_FLRapidID.xml"), Path.Combine(m_sFolder, "XMLDBSchema_FLRapidID.xml"), True)
@@ -106,7 +106,7 @@ Public Class LandeVoTests
         Return CType(oForm.GetType().GetField(sName, FLAGS).GetValue(oForm), Control)
     End Function
 
-    ' Match mode takes one print (006's dialog, on a device other than an MC75): a print of the
+    ' Match mode takes one print (DradaRo's dialog, on a device other than an MC75): a print of the
     ' finger set as the second server finger is stored with the SID typed in frmMatchData.
     <Fact>
     Public Sub NewMatchRecordTakesAPrintOfTheSecondServerFinger()
@@ -186,7 +186,7 @@ Public Class LandeVoTests
                 New Object() {"m_oMUGPDADisplayStatus", New MUGPDADisplayStatus.clsMUGPDADisplayStatus()}}
             GetType(LandeVo.frmLandeVo).GetField(CStr(oSet(0)), FLAGS).SetValue(oForm, oSet(1))
         Next
-        ' 002's form answered with the old password and a new one (officer4 may not change it)
+        ' ElviZo's form answered with the old password and a new one (officer4 may not change it)
         Dim oTimer As New Timer With {.Interval = 50}
         AddHandler oTimer.Tick, Sub()
                                     Dim oPassword As ElviZo.frmPassword2 = Application.OpenForms.OfType(Of ElviZo.frmPassword2)().FirstOrDefault()

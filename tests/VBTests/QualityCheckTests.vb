@@ -1,4 +1,4 @@
-' 018 clsMUGPDAFPQualityCheck.QualityCheckFC2 through the native FC2 quality engine stand-in.
+' clsMUGPDAFPQualityCheck.QualityCheckFC2 through the native FC2 quality engine stand-in.
 Public Class QualityCheckTests
 
     <Fact> Public Sub RingPrintGivesQualityAndOneCore()

@@ -1,7 +1,7 @@
-' 020 clsMUGPDAXMLDB with the schema that ships with 012 (src/LandeVo/XMLDBSchema_FLRapidID.xml).
+' clsMUGPDAXMLDB with the schema that ships with LandeVo (src/LandeVo/XMLDBSchema_FLRapidID.xml).
 Public Class XMLDBTests
 
-    ' A store in a fresh folder holding a copy of 012's schema.
+    ' A store in a fresh folder holding a copy of LandeVo's schema.
     Private Function NewDB(ByVal lMaxRecords As Long) As MUGPDAXMLDB.clsMUGPDAXMLDB
         Dim sRoot As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(sRoot, "src/LandeVo/XMLDBSchema_FLRapidID.xml"))
