@@ -8,7 +8,7 @@ Public Class clsConfigData
     Private m_sLastError As String = ""
 
     Public Function LoadDataFromFileLl(ByVal sFileName As String) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim sLines() As String
         Dim iLoop, iPos As Integer
 
@@ -22,7 +22,7 @@ Public Class clsConfigData
             End If
         Next
         Return 0
-L0:
+ErrorHandler:
         m_sLastError = "clsConfigData.LoadDataFromFileLl: " & Err.Number & " - " & Err.Description
         Return 1
     End Function

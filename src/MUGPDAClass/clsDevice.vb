@@ -42,7 +42,7 @@ Public Class clsDevice
     End Function
 
     Public Function GetDeviceName(ByRef sName As String) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim hKey As IntPtr
         Dim oData(511) As Byte
         Dim iType As Integer
@@ -62,7 +62,7 @@ Public Class clsDevice
         End If
         sName = Encoding.Unicode.GetString(oData, 0, iSize).TrimEnd(Chr(0))
         Return 0
-L0:
+ErrorHandler:
         m_sLastError = "clsDevice.GetDeviceName: " & Err.Number & " - " & Err.Description
         Return 1
     End Function
@@ -71,7 +71,7 @@ L0:
     ''' The HAL device id as hex: the preset id, a dash, the platform id.
     ''' </summary>
     Public Function GetDeviceId(ByRef sId As String) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oBuf(19) As Byte
         Dim iOut As Integer
 
@@ -90,7 +90,7 @@ L0:
         sId = BitConverter.ToString(oBuf, BitConverter.ToInt32(oBuf, 4), BitConverter.ToInt32(oBuf, 8)).Replace("-", "") & _
             "-" & BitConverter.ToString(oBuf, BitConverter.ToInt32(oBuf, 12), BitConverter.ToInt32(oBuf, 16)).Replace("-", "")
         Return 0
-L0:
+ErrorHandler:
         m_sLastError = "clsDevice.GetDeviceId: " & Err.Number & " - " & Err.Description
         Return 1
     End Function
@@ -100,7 +100,7 @@ L0:
     ''' device does not answer.
     ''' </summary>
     Public Function GetHardware() As String
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oBuf(255) As Byte
         Dim sOemInfo As String
 
@@ -110,7 +110,7 @@ L0:
         End If
         sOemInfo = Trim(Encoding.Unicode.GetString(oBuf).Split(Chr(0))(0))
         Return sOemInfo.Substring(sOemInfo.LastIndexOf(" ") + 1)
-L0:
+ErrorHandler:
         m_sLastError = "clsDevice.GetHardware: " & Err.Number & " - " & Err.Description
         Return ""
     End Function

@@ -32,7 +32,7 @@ Public Class clsMUGPDAFPQualityCheck
                                     ByRef iDeltas As Integer) As Integer
 
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         Dim sbBmpFileName As New StringBuilder(sBmpFileName)
         Dim iReturn As Integer = 0
@@ -48,7 +48,7 @@ Public Class clsMUGPDAFPQualityCheck
 
         Return 0        ' success
 
-L0:
+ErrorHandler:
 
         m_sLastError = "MUGPDAFPQualityCheck.QualityCheckFC2: " & Err.Number & " - " & Err.Description & vbCrLf _
                             & Err.LastDllError & vbCrLf _

@@ -19,7 +19,7 @@ Public Class clsMUGPDAHuffman
 
     Public Function EncodeFile(ByVal sInFileName As String, ByVal sOutFileName As String) As Integer
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         Dim oData() As Byte = System.IO.File.ReadAllBytes(sInFileName)
         Dim lCount(255) As Long
@@ -110,7 +110,7 @@ Public Class clsMUGPDAHuffman
 
         Return 0        ' success
 
-L0:
+ErrorHandler:
 
         m_sLastError = "MUGPDAHuffman.EncodeFile: " & Err.Number & " - " & Err.Description
         Return 1

@@ -14,7 +14,7 @@ Public Class clsMUGPDAWebFIO
     End Function
 
     Public Function FileExists(ByVal bMapPath As Boolean, ByVal sFileName As String, ByRef bExists As Boolean) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oService As New FIO
 
         FileExists = 1
@@ -22,13 +22,13 @@ Public Class clsMUGPDAWebFIO
         bExists = oService.FileExists(bMapPath, sFileName)
         FileExists = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.GetType.ToString() & ".FileExists - " & sFileName & "): " & _
                 Err.Number & " - " & Err.Description
     End Function
 
     Public Function ReadFile(ByVal bMapPath As Boolean, ByVal sFileName As String, ByRef oFileContents() As Byte) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oService As New FIO
 
         ReadFile = 1
@@ -36,7 +36,7 @@ L0:
         oFileContents = oService.ReadFile(bMapPath, sFileName)
         ReadFile = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.GetType.ToString() & ".ReadFile - " & sFileName & "): " & _
                 Err.Number & " - " & Err.Description
     End Function

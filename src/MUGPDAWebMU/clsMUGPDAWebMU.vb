@@ -17,7 +17,7 @@ Public Class clsMUGPDAWebMU
 
     ' sPath ends with a path separator (the callers' executable folder).
     Public Function CheckForUpdates(ByVal sPath As String, ByVal sDeviceId As String, ByVal sAppName As String, ByRef iFilesReceived As Integer) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim oService As New MU
         Dim sUpdatePath As String = sPath & "MUUpdate\"
         Dim sLine, sName As String
@@ -36,13 +36,13 @@ Public Class clsMUGPDAWebMU
         Next
         CheckForUpdates = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.GetType.ToString() & ".CheckForUpdates): " & _
                 Err.Number & " - " & Err.Description
     End Function
 
     Public Function PrepForUpdate(ByVal sExecutable As String, ByRef bStartUpdate As Boolean, ByRef sNewExecutable As String) As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim sDir As String = Path.GetDirectoryName(sExecutable)
         Dim sUpdatePath As String = Path.Combine(sDir, "MUUpdate")
 
@@ -61,7 +61,7 @@ L0:
         End If
         PrepForUpdate = 0
         Exit Function
-L0:
+ErrorHandler:
         m_sLastError = "Error (" & Me.GetType.ToString() & ".PrepForUpdate): " & _
                 Err.Number & " - " & Err.Description
     End Function
