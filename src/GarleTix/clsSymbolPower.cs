@@ -53,7 +53,7 @@ namespace GarleTix
 
 				// Asks the peripheral to power the UPEK TCRD3A components and switch off the
 				// Cypress SX2 chip.
-				retVal = ActivatePeripheral((byte)BSCR7000.MessageValues.BSCR7000.ActivatePeripheral.UPEKNoCypress);
+				retVal = ActivatePeripheral(BSCR7000.MessageValues.BSCR7000.ActivatePeripheral.UPEKNoCypress);
 				if (retVal != 0)
 				{
 					return retVal;
@@ -85,9 +85,9 @@ namespace GarleTix
 			{
 				// The return values are ignored; both cleanup steps swallow their own exceptions
 				// and always return 0.
-				int i = this.PowerOffCOM2();
+				this.PowerOffCOM2();
 
-				i = this.PowerOffCOM1();
+				this.PowerOffCOM1();
 			}
 			catch(Exception ex)
 			{
@@ -207,13 +207,13 @@ namespace GarleTix
 					sCommand = "set";
 					// The payload is the message ID, the peripheral ID and a trailing zero byte,
 					// sent on MDP port 0.
-					data[0] = (byte)BSCR7000.MessageIDs.BSCR7000.ActivatePeripheral; 
+					data[0] = BSCR7000.MessageIDs.BSCR7000.ActivatePeripheral; 
 					data[1] = ui8Periph; 
 					data[2] = 0x0;
 
 					sCommand = "send";
 
-					m_oMDPSerialPort.Send(new MDPMessage((byte)BSCR7000.MDPPorts.BSCR7000, data)); 
+					m_oMDPSerialPort.Send(new MDPMessage(BSCR7000.MDPPorts.BSCR7000, data)); 
 				}
 				else
 				{
