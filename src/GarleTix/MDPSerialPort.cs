@@ -12,7 +12,7 @@ public class MDPSerialPort
     // Default parameters
     protected readonly static string DefaultCOMPort = "COM1";
     /// <summary>
-    /// The parameterless constructor opens COM1 at 9600 baud, which is how clsSymbolPower powers
+    /// The parameterless constructor sets up COM1 at 9600 baud, which is how clsSymbolPower powers
     /// the peripheral.
     /// </summary>
     protected const int DefaultBaudRate = 9600;

@@ -130,9 +130,8 @@ namespace GarleTix
 		{
 			bool COM2exists = false;
 			string COM2portName = "COM2";
-			// 12 polls 250 ms apart give about 3 seconds of waiting, despite the wording of the
-			// comment here.
-			int maxIterations = 12; // wait seconds for the device to appear
+			// 12 polls 250 ms apart give about 3 seconds of waiting.
+			int maxIterations = 12; // polls to wait for the device to appear
 			try 
 			{
 				while(false == COM2exists)
