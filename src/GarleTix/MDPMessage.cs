@@ -18,7 +18,7 @@ public class MDPMessage
     /// </summary>
     public MDPMessage()
     {
-        Create((byte)0x0, null);
+        Create(0x0, null);
     }
 
     /// <summary>
@@ -56,11 +56,11 @@ public class MDPMessage
             if (m_message != null)
             {
                 // Data skips the 3 header bytes; for example, a 6-byte message gives 3 data bytes.
-                retVal = new byte[m_message.Length - 3];
+                retVal = new byte[m_message.Length - IndexData];
 
                 for (int i = 0; i < retVal.Length; i++)
                 {
-                    retVal[i] = m_message[3 + i];
+                    retVal[i] = m_message[IndexData + i];
                 }
             }
 
@@ -71,12 +71,12 @@ public class MDPMessage
     /// <summary>
     /// Get the port number of the message
     /// </summary>
-    public byte Port => this.m_message[1];
+    public byte Port => this.m_message[IndexPort];
 
     /// <summary>
     /// Get the size of the data
     /// </summary>
-    public int DataLength => m_message.Length - 3;
+    public int DataLength => m_message.Length - IndexData;
 
     /// <summary>
     /// Get the size of the message (message + overhead)
@@ -86,7 +86,7 @@ public class MDPMessage
     protected void Create(byte port, byte[] data)
     {
         // With 3 data bytes the buffer is 3 + 3 = 6 bytes.
-        int messageLength = 3;
+        int messageLength = IndexData;
         if (data != null)
         {
             messageLength += data.Length;
@@ -94,21 +94,21 @@ public class MDPMessage
 
         m_message = new byte[messageLength];
 
-        m_message[0] = MDPMessage.SyncByte;
-        m_message[1] = port;
+        m_message[IndexSyncByte] = MDPMessage.SyncByte;
+        m_message[IndexPort] = port;
         if (data != null)
         {
             // The length field is a single byte, so the data must be 255 bytes or fewer; longer
             // data is truncated here to its low 8 bits, while the buffer still holds all of it.
-            m_message[2] = (byte)data.Length;
+            m_message[IndexLength] = (byte)data.Length;
             for (int i = 0; i < data.Length; i++)
             {
-                m_message[3 + i] = data[i];
+                m_message[IndexData + i] = data[i];
             }
         }
         else
         {
-            m_message[2] = 0x0;
+            m_message[IndexLength] = 0x0;
         }
     }
 
