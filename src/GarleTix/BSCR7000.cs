@@ -11,6 +11,10 @@ public class BSCR7000
 	public const int FileDataTransferMax	   = 26;
 
 	/* BSC status bits */
+	/// <summary>
+	/// The status byte is split into a 2-bit state (mask 0x03), unused bits, and a file error
+	/// flag in bit 7.
+	/// </summary>
 	public class Status
 	{
 		/* MDP state mask */
@@ -18,10 +22,6 @@ public class BSCR7000
 
 		/* unused */
 		public const byte Unused04					= 0x04;
-		/// <summary>
-		/// The status byte is split into a 2-bit state (mask 0x03), unused bits, and a file error
-		/// flag in bit 7.
-		/// </summary>
 		public const byte Unused08					= 0x08;
 		public const byte Unused10					= 0x10;
 		public const byte Unused20					= 0x20;
