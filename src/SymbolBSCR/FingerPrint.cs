@@ -469,9 +469,8 @@ namespace Symbol.BSCR
         public static FingerPrintReturnCode
             STGetSessionCfg(ref SessionCfgStruct_V1 pSessionCfg, uint SessionCfgSize)
         {
-            // The leading 1 is the same value as SESSION_CFG_V1. Only the version 1 structure is
-            // exposed here.
-            return STGetSessionCfg(1, ref pSessionCfg, SessionCfgSize);
+            // Only the version 1 structure is exposed here.
+            return STGetSessionCfg(SESSION_CFG_V1, ref pSessionCfg, SessionCfgSize);
         }
 
 
@@ -484,8 +483,8 @@ namespace Symbol.BSCR
         public static FingerPrintReturnCode
             STSetSessionCfg(ref SessionCfgStruct_V1 pSessionCfg, uint SessionCfgSize)
         {
-            // The leading 1 selects the version 1 layout, matching STGetSessionCfg.
-            return STSetSessionCfg(1, ref pSessionCfg, SessionCfgSize);
+            // SESSION_CFG_V1 selects the version 1 layout, matching STGetSessionCfg.
+            return STSetSessionCfg(SESSION_CFG_V1, ref pSessionCfg, SessionCfgSize);
         }
 
 
@@ -496,12 +495,12 @@ namespace Symbol.BSCR
         [DllImport("tci.dll",
              EntryPoint = "STGetSessionCfg")]
         private static extern FingerPrintReturnCode
-            STGetSessionCfg(int SensorVersion, ref SessionCfgStruct_V1 pSessionCfg, uint SessionCfgSize);
+            STGetSessionCfg(int SessionCfgVersion, ref SessionCfgStruct_V1 pSessionCfg, uint SessionCfgSize);
 
         [DllImport("tci.dll",
              EntryPoint = "STSetSessionCfg")]
         private static extern FingerPrintReturnCode
-            STSetSessionCfg(int SensorVersion, ref SessionCfgStruct_V1 pSessionCfg, uint SessionCfgSize);
+            STSetSessionCfg(int SessionCfgVersion, ref SessionCfgStruct_V1 pSessionCfg, uint SessionCfgSize);
 
         [DllImport("tci.dll",
              EntryPoint = "STReadAppReg")]
