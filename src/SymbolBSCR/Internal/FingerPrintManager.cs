@@ -264,7 +264,7 @@ namespace Symbol.BSCR.Internal
                 return null;
 
             // Size of the image data to grab.
-            uint imageSize = Convert.ToUInt32(SensorInfo.ImageWidth * SensorInfo.ImageHeight / 1);
+            uint imageSize = Convert.ToUInt32(SensorInfo.ImageWidth * SensorInfo.ImageHeight);
             // One byte per pixel, so a 256 x 360 sensor needs a 92160-byte buffer.
             byte[] image = new byte[imageSize];
             
