@@ -43,14 +43,14 @@ L0:
 
         Dim lWindowTopPosition As Int64
         Dim lWindowLeftPosition As Int64
-        Dim lWindowsTaskbarHeight As Int64
+        Dim lWorkingFormHeight As Int64
         Dim lWorkingFormWidth As Int64
 
-        Dim oDisplayStatus As New MUGPDADisplayForm.clsMUGPDADisplayForm
+        Dim oDisplayForm As New MUGPDADisplayForm.clsMUGPDADisplayForm
 
         'Position and Size the Form
-        Call oDisplayStatus.GetWorkingDimensions(Me, lWindowTopPosition, lWindowLeftPosition, lWindowsTaskbarHeight, lWorkingFormWidth, Me.InputPanel1)
-        Me.btnOK.Top = (lWindowsTaskbarHeight - Me.btnOK.Height) - 8
+        Call oDisplayForm.GetWorkingDimensions(Me, lWindowTopPosition, lWindowLeftPosition, lWorkingFormHeight, lWorkingFormWidth, Me.InputPanel1)
+        Me.btnOK.Top = (lWorkingFormHeight - Me.btnOK.Height) - 8
         Me.btnOK.Left = lWindowLeftPosition + 3
         Me.btnOK.Width = lWorkingFormWidth - 9
         Me.lblNoHit.Top = Me.btnOK.Top - Me.lblNoHit.Height - 6

@@ -8,7 +8,7 @@ Public Class frmReviewTransaction
     Private m_oReviewDescriptions() As clsReviewDescription
     Private m_lNumReviewDescriptions As Long = 0
     Private m_sDefaultHitReviewDescription As String = ""
-    Private m_sOtherHitReviewDescription As String = ""
+    Private m_sOtherReviewDescription As String = ""
 
     ''' <summary>
     ''' Shows the dialog modally and returns True only when OK closed it. The ByRef values are
@@ -26,7 +26,7 @@ Public Class frmReviewTransaction
         ByRef sComments As String _
         ) As Boolean
         m_sDefaultHitReviewDescription = sDefaultHITReviewDescription
-        m_sOtherHitReviewDescription = sOtherReviewDescription
+        m_sOtherReviewDescription = sOtherReviewDescription
         m_oReviewDescriptions = oReviewDescriptions
         m_lNumReviewDescriptions = lNumReviewDescriptions
 
@@ -67,7 +67,7 @@ Public Class frmReviewTransaction
         For i = 0 To m_lNumReviewDescriptions - 1
             ' The list holds the "other" description plus every hit description except the default
             ' one.
-            If (m_oReviewDescriptions(i).Description = m_sOtherHitReviewDescription) _
+            If (m_oReviewDescriptions(i).Description = m_sOtherReviewDescription) _
             Or (m_oReviewDescriptions(i).IsHit = 1 And m_oReviewDescriptions(i).Description <> m_sDefaultHitReviewDescription) Then
                 cboDescription.Items.Add(m_oReviewDescriptions(i).Description)
 
