@@ -114,17 +114,17 @@ Public Class clsBWConnectivityCheck
         Me.UpdateTimer.Interval = 60000
     End Sub
 
-    Private Sub m_oWorker_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles UpdateBackgroundWorker.DoWork
+    Private Sub UpdateBackgroundWorker_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles UpdateBackgroundWorker.DoWork
         If Me.m_bDisabled Then Exit Sub
         Call Me.BackgroundWorker_DoWork(sender, e)
     End Sub
 
-    Private Sub m_oWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles UpdateBackgroundWorker.RunWorkerCompleted
+    Private Sub UpdateBackgroundWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles UpdateBackgroundWorker.RunWorkerCompleted
         If Me.m_bDisabled Then Exit Sub
         Call Me.BackgroundWorker_RunWorkerCompleted(sender, e)
     End Sub
 
-    Private Sub m_oUpdateTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpdateTimer.Tick
+    Private Sub UpdateTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpdateTimer.Tick
         Call Me.OnTick()
     End Sub
 
