@@ -461,8 +461,8 @@ ErrorHandler:
         Me.m_bSettingsRead = True ' From here on an exit saves them
         If iRetFromFunc <> 0 Then
             ' Just default the values
-            Me.m_sRFPCode = "003"
-            Me.m_sSettings = "1100111"
+            Me.m_sRFPCode = clsFLRapidID.sDEFAULTRFP
+            Me.m_sSettings = clsFLRapidID.sDEFAULTSETTINGS
         End If
 
         ' FORCE THESE VALUES FOR NOW
@@ -3010,13 +3010,13 @@ ErrorHandler:
         Dim sKey As String
         Dim sValue As String
 
-        Me.m_sAvailableSettings = "3" & New String("1"c, "1100111".Length - 1)
+        Me.m_sAvailableSettings = "3" & New String("1"c, clsFLRapidID.sDEFAULTSETTINGS.Length - 1)
         Me.m_sAvailableRFPs = New String("1"c, Me.m_oFLRapidID.GetRFPCodeList().Length - 1)
 
         If Not File.Exists(sFileName) Then
             ' No .info file; hence, use default settings
-            Me.m_sRFPCode = "003"
-            Me.m_sSettings = "1100111"
+            Me.m_sRFPCode = clsFLRapidID.sDEFAULTRFP
+            Me.m_sSettings = clsFLRapidID.sDEFAULTSETTINGS
             iRetFromFunc = Me.ReadUserSettingsFromServer()
             If Not iRetFromFunc = 0 Then Return iRetError
             Return 0 ' Success, but no file
@@ -3179,7 +3179,7 @@ ErrorHandler:
         Me.m_sSettings = sSourceType ' New settings
 
         If Mid(Me.m_sAvailableRFPs, CInt(Me.m_sRFPCode), 1) = "0" Then
-            Me.m_sRFPCode = "003"
+            Me.m_sRFPCode = clsFLRapidID.sDEFAULTRFP
         End If
         Return 0 ' Success
 

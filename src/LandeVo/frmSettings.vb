@@ -174,12 +174,12 @@ Public Class frmSettings
                 Exit Function
             End If
 
-            chkCriminalHistoryFull.Checked = m_oFLRapidID.ParseSettings(m_sSettings, 2)
-            chkCriminalHistorySummary.Checked = m_oFLRapidID.ParseSettings(m_sSettings, 3)
-            chkSIDOnly.Checked = m_oFLRapidID.ParseSettings(m_sSettings, 4)
-            chkWantsWarrants.Checked = m_oFLRapidID.ParseSettings(m_sSettings, 5)
-            chkIIIStatusCheck.Checked = m_oFLRapidID.ParseSettings(m_sSettings, 6)
-            chkIIICriminalHistoryFull.Checked = m_oFLRapidID.ParseSettings(m_sSettings, 7)
+            chkCriminalHistoryFull.Checked = m_oFLRapidID.ParseSettings(m_sSettings, clsFLRapidID.iSettingsIndex_CriminalHistoryFull)
+            chkCriminalHistorySummary.Checked = m_oFLRapidID.ParseSettings(m_sSettings, clsFLRapidID.iSettingsIndex_CriminalHistorySummary)
+            chkSIDOnly.Checked = m_oFLRapidID.ParseSettings(m_sSettings, clsFLRapidID.iSettingsIndex_SIDOnly)
+            chkWantsWarrants.Checked = m_oFLRapidID.ParseSettings(m_sSettings, clsFLRapidID.iSettingsIndex_WantsWarrants)
+            chkIIIStatusCheck.Checked = m_oFLRapidID.ParseSettings(m_sSettings, clsFLRapidID.iSettingsIndex_IIIStatusCheck)
+            chkIIICriminalHistoryFull.Checked = m_oFLRapidID.ParseSettings(m_sSettings, clsFLRapidID.iSettingsIndex_IIICriminalHistoryFull)
 
             ' First character of the available settings: "1" allows only Search, "2" only Match,
             ' "3" both. A forced single mode overrides the saved choice; any other value leaves
@@ -199,12 +199,12 @@ Public Class frmSettings
                 rbMatch.Enabled = True
             End If
             ' Checkboxes are enabled by the same positions 2 to 7 of the available settings.
-            chkCriminalHistoryFull.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, 2)
-            chkCriminalHistorySummary.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, 3)
-            chkSIDOnly.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, 4)
-            chkWantsWarrants.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, 5)
-            chkIIIStatusCheck.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, 6)
-            chkIIICriminalHistoryFull.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, 7)
+            chkCriminalHistoryFull.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, clsFLRapidID.iSettingsIndex_CriminalHistoryFull)
+            chkCriminalHistorySummary.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, clsFLRapidID.iSettingsIndex_CriminalHistorySummary)
+            chkSIDOnly.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, clsFLRapidID.iSettingsIndex_SIDOnly)
+            chkWantsWarrants.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, clsFLRapidID.iSettingsIndex_WantsWarrants)
+            chkIIIStatusCheck.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, clsFLRapidID.iSettingsIndex_IIIStatusCheck)
+            chkIIICriminalHistoryFull.Enabled = m_oFLRapidID.ParseSettings(m_sAvailableSettings, clsFLRapidID.iSettingsIndex_IIICriminalHistoryFull)
 
             'enforce logic tree assigned enabled (greying out) to settings
             chkCriminalHistoryFull.Checked = chkCriminalHistoryFull.Checked And chkCriminalHistoryFull.Enabled
