@@ -856,7 +856,6 @@ ErrorHandler:
         Dim sResponse As String
         Dim sValues() As String
         Dim iRetCode As Integer
-        Dim i As Integer
         Const iNumData As Integer = 3
         Dim j As Integer
         Dim oReviewDescriptionData As clsReviewDescription
@@ -875,11 +874,10 @@ ErrorHandler:
         ' Parse the response
         sResponse = CStr(oRequestingData(0))
         sValues = Split(sResponse, ",")
-        i = iNumData
-        Me.m_lNumReviewDescriptions = CInt(sValues.Length / i)
+        Me.m_lNumReviewDescriptions = CInt(sValues.Length / iNumData)
         ReDim Me.m_oReviewDescriptions(Me.m_lNumReviewDescriptions - 1)
         For j = 0 To Me.m_lNumReviewDescriptions - 1
-            Dim x As Integer = j * i
+            Dim x As Integer = j * iNumData
             oReviewDescriptionData = New clsReviewDescription()
             oReviewDescriptionData.Description = sValues(x + 0)
             oReviewDescriptionData.IsHit = CInt(sValues(x + 1))
@@ -1110,7 +1108,6 @@ ErrorHandler:
 
     Private Function DeInitImportUI() As Integer
         Const iRetSuccess As Integer = 0
-        Dim iRetFailed As Integer = 1
 
         On Error Resume Next
         If Not Me.m_oImportUI Is Nothing Then
@@ -1273,8 +1270,7 @@ ErrorHandler:
             End If
 
             ' Store the fingerprint file separately and update the file name variable (like GUID)
-            Dim oGuid As Guid = Guid.NewGuid()
-            sGUID = oGuid.ToString()
+            sGUID = Guid.NewGuid().ToString()
             sPrint01FileName = sGUID & ".fp1.bmp"
             iRetFromFunc = Me.WriteFile(Me.m_sImagesPath & sPrint01FileName, oFingerImage1)
             If Not iRetFromFunc = 0 Then
@@ -1373,9 +1369,9 @@ ErrorHandler:
         Const iRetFailed As Integer = 1
         On Error GoTo ErrorHandler
 
-        Dim bFailed As Boolean = Me.CaptureFPsLl(sFinger1, oFingerImage1, sFinger2, oFingerImage2, bMatch, bCaptured)
+        Dim iRetFromFunc As Integer = Me.CaptureFPsLl(sFinger1, oFingerImage1, sFinger2, oFingerImage2, bMatch, bCaptured)
         Me.DeInitImportUI()
-        Return CInt(bFailed)
+        Return iRetFromFunc
 
 ErrorHandler:
         Me.DeInitImportUI()
@@ -1390,7 +1386,6 @@ ErrorHandler:
         Const iRetFailed As Integer = 1
         On Error GoTo ErrorHandler
         Dim bUIDisplayed As Boolean
-        Dim iType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
         Dim oImportUI As MUGPDAImportUI.clsImportUI
 
         bCaptured = False
@@ -1435,7 +1430,6 @@ ErrorHandler:
             Return 0 ' Success, but user cancelled
         End If
         oFingerImage1 = Me.m_oImportUI.ImageByteArray
-        iType = Me.m_oImportUI.ImageType
         sFinger1 = Me.m_oImportUI.Finger
 
         ' Check if finger selected is an index or middle finger
@@ -1471,7 +1465,6 @@ ErrorHandler:
             oImportUI = Nothing
             If Not bUIDisplayed Then Return 0 ' Success, but user cancelled
             oFingerImage2 = Me.m_oImportUI.ImageByteArray
-            iType = Me.m_oImportUI.ImageType
             sFinger2 = Me.m_oImportUI.Finger
         End If
         bCaptured = True
@@ -1486,18 +1479,17 @@ ErrorHandler:
     Private Function WriteFPConfig() As Integer
         Const iRetFailed As Integer = 1
         On Error GoTo ErrorHandler
-        Dim bWriteFile As Boolean
+        Dim iRetFromFunc As Integer
         Dim sFileName As String
         Dim sFileContents As String
 
         ' Write a file containing the fingerprint quality configuration (if using it)
         sFileName = Me.m_sPath & m_sFPConfigFileName
-        sFileContents = String.Empty
         sFileContents = "FP Quality Check: " & Me.m_bFPQualityCheck.ToString() & vbNewLine
         sFileContents &= "FP Quality Threshold: " & Me.m_iFPQualityThreshold.ToString() & vbNewLine
         sFileContents &= "FP Quality Minutiae Points: " & Me.m_iFPQualityMinutiaePoints.ToString() & vbNewLine
-        bWriteFile = Me.WriteFile(sFileName, sFileContents)
-        If bWriteFile Then Return iRetFailed
+        iRetFromFunc = Me.WriteFile(sFileName, sFileContents)
+        If Not iRetFromFunc = 0 Then Return iRetFailed
         Return 0 ' Success
 
 ErrorHandler:
@@ -1815,7 +1807,6 @@ ErrorHandler:
         Dim iRetFromFunc As Integer
         Dim oRequestingData() As Object
         Dim sTempCode As String = "begin"
-        Dim iRet As Integer
         Dim sRISCResult As String = ""
         Dim sMessage As String = ""
         Dim bIsHit As Boolean = False
@@ -1881,10 +1872,8 @@ ErrorHandler:
             "SubmitAndWaitVersion300", oRequestingData, Me.m_sLastError)
         sTempCode = "reqdone"
 
-        iRet = iRetFromFunc
-
         oDataRow = oRequestingData(10)
-        If iRet = 0 Then
+        If iRetFromFunc = 0 Then
             ' Response was properly completed
             sTempCode = "res"
             sMessage = ""
@@ -1975,8 +1964,7 @@ ErrorHandler:
             Else
                 ' Write the Front image to the file path
                 If Not (oFrontImage Is Nothing) Then
-                    Dim oGuid As Guid = Guid.NewGuid()
-                    sFrontImageFileName = oGuid.ToString() & ".ffa.jpg" ' Store the front image as a JPG b/c of large file size
+                    sFrontImageFileName = Guid.NewGuid().ToString() & ".ffa.jpg" ' Store the front image as a JPG b/c of large file size
                     iRetFromFunc = Me.WriteFile(Me.m_sImagesPath & sFrontImageFileName, oFrontImage)
                     If Not iRetFromFunc = 0 Then
                         Return iRetError
@@ -2102,7 +2090,6 @@ ErrorHandler:
         On Error GoTo ErrorHandler
         Dim iRetFromFunc As Integer
         Dim oReviewTransactionData() As Object
-        Dim iRetCode As Integer
         Dim sTempCode As String = "begin"
 
         ' Clear the error message 
@@ -2158,10 +2145,9 @@ ErrorHandler:
         iRetFromFunc = Me.m_oRemoteServer.HandleRequest(Me.m_iClientVersion, _
             "MUGRemoteServerHandlerFLRapidID.clsMUGRemoteServerHandlerFLRapidID", _
             "ReviewTransactionWithRefNum", oReviewTransactionData, Me.m_sLastError)
-        iRetCode = iRetFromFunc
 
-        ' Handle the iRet value returned
-        If iRetCode = 0 Then
+        ' Handle the value returned
+        If iRetFromFunc = 0 Then
             ' Success - change status of record
             iRetFromFunc = Me.m_oDB.SetFieldValue("Status", "Complete", oDataRow)
             If Not iRetFromFunc = 0 Then
@@ -2379,10 +2365,7 @@ ErrorHandler:
     ' Given a listview item, get the record's Key (Record ID)
     ' **************************************************************************************
     Private Function GetListItemKey(ByVal oLItem As ListViewItem) As String
-        Dim sKey As String
-
-        sKey = oLItem.SubItems.Item(1).Text
-        Return sKey
+        Return oLItem.SubItems.Item(1).Text
     End Function ' GetListItemKey
 
     ' ----------------------------------------------------------------------------------
@@ -3539,13 +3522,10 @@ ErrorHandler:
     ' in the data row
     ' **************************************************************************************
     Private Function ClearImagesFromDataRow(ByRef oDataRow() As Object) As Integer
-        Dim iRet As Integer = 1
-
         Me.m_oDB.SetFieldValue("Print01", Nothing, oDataRow)
         Me.m_oDB.SetFieldValue("Print02", Nothing, oDataRow)
         Me.m_oDB.SetFieldValue("FrontImage", Nothing, oDataRow)
-        iRet = 0
-        Return iRet
+        Return 0
     End Function ' ClearImagesFromDataRow
 
     ' **************************************************************************************
@@ -3564,8 +3544,7 @@ ErrorHandler:
         iRetFromFunc = 0
 
         ' GUID for new file names
-        Dim oGuid As Guid = Guid.NewGuid()
-        sGUID = oGuid.ToString()
+        sGUID = Guid.NewGuid().ToString()
 
         ' First print filename
         sFileName = ""
@@ -3713,7 +3692,6 @@ ErrorHandler:
     ' getByteArrLength
     ' **************************************************************************************
     Private Function GetByteArrLength(ByRef oArr() As Byte) As Integer
-        Dim iLength As Integer = 0
         On Error GoTo ErrorHandler
         Return oArr.Length
 ErrorHandler:
@@ -3922,7 +3900,6 @@ ErrorHandler:
     Private Sub mnuFileTestPrints_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileTestPrints.Click
         On Error GoTo ErrorHandler
         Dim bRet As Boolean = False
-        Dim iRet As Integer = 0
         Dim oTestPrintsUI As New frmTestTransaction()
 
         bRet = oTestPrintsUI.Display(Me.m_sTestFinger1, Me.m_sTestFinger2, Me.m_sTestFingerFileName1, Me.m_sTestFingerFileName2)
