@@ -3116,7 +3116,7 @@ ErrorHandler:
         Dim sAvailableSettings As String = ""
         Dim sAvailableRFPSettings As String = ""
 
-        Dim sSourceType As String = ""
+        Dim sNewSettings As String = ""
 
         ' Request the user's settings and the available settings
         iRetCode = 0
@@ -3144,22 +3144,22 @@ ErrorHandler:
         Me.m_sSettings = sSettings
         Me.m_sRFPCode = sRFPCode
         If Mid(Me.m_sAvailableSettings, 1, 1) = "1" Then
-            sSourceType = "1"
+            sNewSettings = "1"
         ElseIf Mid(Me.m_sAvailableSettings, 1, 1) = "2" Then
-            sSourceType = "2"
+            sNewSettings = "2"
         ElseIf Mid(Me.m_sAvailableSettings, 1, 1) = "3" Then ' If there is both a Match and Search...
-            sSourceType = Mid(Me.m_sSettings, 1, 1)
+            sNewSettings = Mid(Me.m_sSettings, 1, 1)
         End If
 
         ' Starting at index = 2, loop through and determine what settings are available
         For iLcv = 2 To Me.m_sSettings.Length
             If Mid(Me.m_sAvailableSettings, iLcv, 1) = "0" Then ' Setting not available
-                sSourceType = sSourceType & "0"
+                sNewSettings = sNewSettings & "0"
             Else
-                sSourceType = sSourceType & Mid(Me.m_sSettings, iLcv, 1)
+                sNewSettings = sNewSettings & Mid(Me.m_sSettings, iLcv, 1)
             End If
         Next
-        Me.m_sSettings = sSourceType ' New settings
+        Me.m_sSettings = sNewSettings
 
         If Mid(Me.m_sAvailableRFPs, CInt(Me.m_sRFPCode), 1) = "0" Then
             Me.m_sRFPCode = clsFLRapidID.sDEFAULTRFP
@@ -3924,16 +3924,16 @@ ErrorHandler:
     ' #######################################################################
     Private Sub mnuFileChangePassword_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileChangePassword.Click
         On Error GoTo ErrorHandler
-        Dim bRet As Boolean = False
+        Dim bPasswordChanged As Boolean = False
         Dim iRet As Integer
 
         ' Execute the Change Password UI
-        iRet = Me.DoPasswordChange(bRet)
+        iRet = Me.DoPasswordChange(bPasswordChanged)
         If Not iRet = 0 Then
             MsgBox(Me.m_sLastError, , Me.Text)
             Exit Sub
         End If
-        If bRet Then MsgBox("Password successfully changed!", , Me.Text)
+        If bPasswordChanged Then MsgBox("Password successfully changed!", , Me.Text)
         Exit Sub
 
 ErrorHandler:
