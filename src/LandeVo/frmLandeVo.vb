@@ -1639,9 +1639,6 @@ ErrorHandler:
         If Me.m_bStatusError Then
             iRet = MsgBox(Me.lblStatus.Text, MsgBoxStyle.OkCancel, "Error Message")
             If iRet = MsgBoxResult.Ok Then Me.ClearErrorMessage()
-        ElseIf Me.m_bStatusError Then
-            iRet = MsgBox(Me.lblStatus.Text, MsgBoxStyle.OkCancel, "Error Message")
-            If iRet = MsgBoxResult.Ok Then Me.ClearErrorMessage()
         End If
     End Sub ' lblStatus_Click
 
@@ -3510,7 +3507,7 @@ ErrorHandler:
             Err.Number & " - " & Err.Description
         Return iRetError
     End Function ' GetRecordsWithMatchingStatus
-#End Region ' DB Functions
+#End Region ' TimerSubmit and bwSubmit Events
 
 #Region " Utility Functions "
     ' ==================================================================================

@@ -23,7 +23,7 @@ Public Class frmSettings
     Dim m_bRegistrationDisplay As Boolean = False
     Dim m_iFontSize As Integer = 11
 
-    Public Sub SetPath(ByVal sPath)
+    Public Sub SetPath(ByVal sPath As String)
         m_sPath = sPath
     End Sub
 
