@@ -960,20 +960,20 @@ ErrorHandler:
     ' Place the controls on the display
     '-----------------------------------------------------------------------------------
     Private Sub PlaceControls()
-        Dim top As Long
-        Dim left As Long
-        Dim bottom As Long
-        Dim right As Long
+        Dim lTop As Long
+        Dim lLeft As Long
+        Dim lHeight As Long
+        Dim lWidth As Long
         Dim oDF As New MUGPDADisplayForm.clsMUGPDADisplayForm()
 
         ' GETTING THE APP DIMENSIONS
         ' -----------------------------------------------------------------------------------
-        oDF.GetWorkingDimensions(Me, top, left, bottom, right, Me.InputPanel1)
+        oDF.GetWorkingDimensions(Me, lTop, lLeft, lHeight, lWidth, Me.InputPanel1)
 
         ' PLACE THE STATUS PANEL
-        Me.pStatus.Top = bottom - Me.pStatus.Height - 8
-        Me.pStatus.Left = left + 3
-        Me.pStatus.Width = right - 9
+        Me.pStatus.Top = lHeight - Me.pStatus.Height - 8
+        Me.pStatus.Left = lLeft + 3
+        Me.pStatus.Width = lWidth - 9
 
         Me.pbConnectivity.Top = 0
         Me.pbConnectivity.Height = Me.pStatus.Height
@@ -1023,7 +1023,7 @@ ErrorHandler:
         End If
 
         ' PLACE THE LISTVIEW
-        Me.lvTransactions.Top = top + 3
+        Me.lvTransactions.Top = lTop + 3
         Me.lvTransactions.Left = Me.pStatus.Left
         Me.lvTransactions.Width = Me.pStatus.Width
         Me.lvTransactions.Height = Me.btnNew.Top - Me.lvTransactions.Top - 6
