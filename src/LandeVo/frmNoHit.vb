@@ -23,8 +23,8 @@ Public Class frmNoHit
         Dim lResult As Integer = 0
 
         ' Runtime errors from here or DisplayImage, such as bytes that do not decode as a bitmap,
-        ' land at L0.
-        On Error GoTo L0
+        ' land at ErrorHandler.
+        On Error GoTo ErrorHandler
 
         ' Must run before DisplayImage, which scales to the box height set here.
         Call PlaceControls()
@@ -35,7 +35,7 @@ Public Class frmNoHit
             System.Windows.Forms.MessageBox.Show(m_sLastError, Me.Text)
         End If
         Exit Sub
-L0:
+ErrorHandler:
         System.Windows.Forms.MessageBox.Show("Error (DisplayInit): " & Err.Number & " - " & Err.Description, Me.Text)
     End Sub
 

@@ -58,7 +58,7 @@ Public Class frmReviewTransaction
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         ' Disabled first so the list is filled only once.
         Timer1.Enabled = False
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         cboDescription.Items.Clear()
         Dim bSelectDescription As Boolean = False
         Dim i As Integer
@@ -86,7 +86,7 @@ Public Class frmReviewTransaction
             cboDescription.SelectedItem = m_sDescription
         End If
         Return
-L0:
+ErrorHandler:
         MsgBox("Error (" & Me.GetType.ToString & ".Timer1_Tick): " & Err.Number & " - " & Err.Description, MsgBoxStyle.OkOnly, Me.Text)
     End Sub
 
@@ -97,7 +97,7 @@ L0:
 
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         ' An empty description keeps the dialog open.
         If cboDescription.Text = "" Then
             MsgBox("Description is required.", MsgBoxStyle.OkOnly, Me.Text)
@@ -112,7 +112,7 @@ L0:
         m_bOK = True
         Me.Close()
         Return
-L0:
+ErrorHandler:
         MsgBox("Error (" & Me.GetType.ToString & ".Timer1_Tick): " & Err.Number & " - " & Err.Description, MsgBoxStyle.OkOnly, Me.Text)
     End Sub
 
