@@ -281,7 +281,7 @@ ErrorHandler:
         Me.lblStatus.ForeColor = System.Drawing.Color.Black()
         Me.UpdateStatusLabel("Initializing ...")
 
-        ' Check to see if we have a Symbol MC75, if so, change the text on the capture button
+        ' On a BEU or DSVIISC device, change the text on the capture button
         Dim iRetFromFunc As Integer
         If m_oDevice.GetHardware() = "BEU" Then
             Me.btnNew.Text = "Capture (F1)"
