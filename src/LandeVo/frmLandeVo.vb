@@ -1489,7 +1489,7 @@ ErrorHandler:
         sFileContents &= "FP Quality Threshold: " & Me.m_iFPQualityThreshold.ToString() & vbNewLine
         sFileContents &= "FP Quality Minutiae Points: " & Me.m_iFPQualityMinutiaePoints.ToString() & vbNewLine
         iRetFromFunc = Me.WriteFile(sFileName, sFileContents)
-        If Not iRetFromFunc = 0 Then Return iRetFailed
+        If iRetFromFunc <> 0 Then Return iRetFailed
         Return 0 ' Success
 
 ErrorHandler:
